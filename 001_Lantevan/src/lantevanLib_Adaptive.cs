@@ -11,6 +11,7 @@ using Lantevan.My;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
 using Application = Microsoft.Office.Interop.Excel.Application;
+using InternalXmlHelper = Lantevan.My.InternalXmlHelper;
 
 namespace Lantevan;
 
