@@ -3,7 +3,7 @@ namespace Hcl
     /// <summary>
     /// The log measurement categories an HQC file holds: M1 Machine, M2 Operator, M3 Auditor.
     /// </summary>
-    public struct deflogMeasurementCategories
+    internal struct deflogMeasurementCategories
     {
         public bool M1;
         public bool M2;
