@@ -10,9 +10,6 @@ Partial Public Class frmMain
 
     Friend WithEvents TabAdaptiivinen As System.Windows.Forms.TabPage
 
-    Public Const FORM_H As Integer = 525
-    Public Const DEBUG_FORM_W As Integer = 1250
-    Public Const DEBUG_FORM_H As Integer = 850
     Private schemaErrors As Integer
     Public CaliperSettings As CaliperSettingsStruct 'TEMP---------------------------------------------
     Private TelineTavu As String

@@ -41,7 +41,6 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Public Const MAXOHJE As Integer = 20
     Private gLanguage As Integer
     Private Sub MuodostaOhjeValikko()
         Dim i, junta As Integer

@@ -369,7 +369,7 @@ Partial Public Class frmMain
     Private Function checkDLLVersion() As Boolean
         Dim retValue As Boolean = False
         Dim dllName As String = ""
-        Dim FileVersionInfo As FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(Application.StartupPath + "\masserhcl.dll")
+        Dim FileVersionInfo As FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(Application.StartupPath + "\LantevanHcl.dll")
 
         ' Either of the two product versions is accepted. Any other product version blocks
         ' initialization.
