@@ -8,8 +8,22 @@ Imports Microsoft.Win32
 ''' LantevanHcl.dll lie) with the program's settings in Mono's registry.
 ''' </summary>
 Public Class FrmMainTests
+    Implements IDisposable
 
     Private Const SettingsKey As String = "SOFTWARE\Lantevan\OfficeHcl"
+    Private ReadOnly work As String = Path.Combine(Path.GetTempPath(), "hclui-tests-" & Guid.NewGuid().ToString("N"))
+    Private caliper As Process
+
+    Public Sub New()
+        ' The WMI stand-in lists only the ports that the test's own caliper registers.
+        Directory.CreateDirectory(Path.Combine(work, "devices"))
+        Environment.SetEnvironmentVariable("HCL_SERIAL_DEVICES", Path.Combine(work, "devices"))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If caliper IsNot Nothing Then Process.Start("kill", caliper.Id.ToString()).WaitForExit()
+        Registry.CurrentUser.DeleteSubKeyTree(SettingsKey, False)
+    End Sub
 
     Private Shared Sub Pump(done As Func(Of Boolean), seconds As Integer)
         Dim ending As Date = Date.Now.AddSeconds(seconds)
@@ -28,6 +42,19 @@ Public Class FrmMainTests
         Return form
     End Function
 
+    ''' <summary>The caliper stand-in on COM(port), its memory in work/memory, linked in the working folder.</summary>
+    Private Function StartCaliper(port As Integer) As String
+        Dim memory = Path.Combine(work, "memory")
+        Dim dir = AppDomain.CurrentDomain.BaseDirectory
+        Do Until File.Exists(Path.Combine(dir, "stubs", "caliper", "caliper.sh"))
+            dir = Path.GetDirectoryName(dir)
+        Loop
+        caliper = Process.Start(New ProcessStartInfo("bash", """" & Path.Combine(dir, "stubs", "caliper", "caliper.sh") & """ " & port & " " & memory) With {.UseShellExecute = False})
+        Pump(Function() File.Exists(Path.Combine(work, "devices", "COM" & port)) And File.Exists("/dev/ttyUSB" & port) And File.Exists("COM" & port), 10)
+        Thread.Sleep(500)
+        Return memory
+    End Function
+
     <Fact>
     Public Sub AFirstStartWritesTheDefaultsAndShowsTheFinnishTabs()
         Registry.CurrentUser.DeleteSubKeyTree(SettingsKey, False)
@@ -38,11 +65,111 @@ Public Class FrmMainTests
             Dim key = Registry.CurrentUser.OpenSubKey(SettingsKey)
             Assert.Equal(Application.StartupPath & "\CaliperInput", key.GetValue("CaliperInputFolder"))
             Assert.Equal(Application.StartupPath & "\CaliperOutput", key.GetValue("CaliperOutputFolder"))
-            ' No caliper port here: the status bar says so.
-            Pump(Function() form.ToolStripStatusLabel2.Text <> "", 10)
-            Assert.StartsWith("Sarjaporttia ei voi avata,", form.ToolStripStatusLabel2.Text)
         Finally
             form.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheEngineStartsOnShownAndTakesAnHqcThroughTheCaliper()
+        Dim memory = StartCaliper(61)
+        Dim settings = HclUI.moSettings.LueAsetukset()
+        settings.caliperInputFolder = Path.Combine(work, "in")
+        settings.caliperOutputFolder = Path.Combine(work, "out")
+        HclUI.moSettings.TallennaAsetukset(settings)
+        Dim form = Started()
+        Try
+            Pump(Function() form.ToolStripStatusLabel1.Text = "Mittasakset yhdistetty", 10)
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "stand.hqc"), Path.Combine(work, "in", "stand_3.hqc"))
+            Pump(Function() Directory.GetFiles(memory, "*hqc").Length = 1, 30)
+            Dim sent = Directory.GetFiles(memory, "*hqc")(0)
+            File.WriteAllText(Path.Combine(memory, "measuring"), File.ReadAllText(sent).Replace("""Machine""", """Operator"""))
+            File.Delete(sent)
+            File.Move(Path.Combine(memory, "measuring"), sent)
+            Pump(Function() File.Exists(Path.Combine(work, "out", "stand_3.hqc")), 30)
+            Pump(Function() form.ToolStripStatusLabel1.Text = "Siirto valmis", 10)
+
+            ' Leaving the caliper tab stops the engine.
+            form.tcOffice.SelectedTab = form.tcOffice_Loader
+            Assert.Equal("Start", form.btnStart.Text)
+        Finally
+            form.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub WithNoCaliperPortSelectingTheCaliperTabAgainRetries()
+        Dim form = Started()
+        Try
+            Pump(Function() form.ToolStripStatusLabel2.Text <> "", 10)
+            Assert.StartsWith("Sarjaporttia ei voi avata,", form.ToolStripStatusLabel2.Text)
+            form.tcOffice.SelectedTab = form.tcOffice_Settings
+            form.ToolStripStatusLabel2.Text = ""
+            form.tcOffice.SelectedTab = form.tcOffice_Caliper
+            Assert.StartsWith("Sarjaporttia ei voi avata,", form.ToolStripStatusLabel2.Text)
+            Assert.Equal("Start", form.btnStart.Text)
+        Finally
+            form.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub LoadSendsTheHexToTheCaliper()
+        Dim memory = StartCaliper(62)
+        Dim hex = Path.Combine(work, "app.hex")
+        File.WriteAllText(hex, "S1130000285F245F2212226A000424290008237C2A" & vbCrLf & "S9030000FC" & vbCrLf & "V2.15" & vbCrLf)
+        Dim form = Started()
+        Try
+            form.tcOffice.SelectedTab = form.tcOffice_Loader
+            form.cmdPolku.Items.Insert(0, hex)
+            form.cmdPolku.SelectedIndex = 0
+            form.cmbSerialPort.SelectedIndex = form.cmbSerialPort.Items.IndexOf("COM62 Lantevan Caliper")
+            form.cmdAsenna.PerformClick()
+            Assert.Equal(("Valmis", 100, "Lataus valmis"), (form.lblHexLataus.Text, form.ProgressBar1.Value, form.ToolStripStatusLabel1.Text))
+            Assert.Equal(File.ReadAllText(hex), File.ReadAllText(Path.Combine(memory, "app.hex")))
+            Assert.Equal(hex, Registry.CurrentUser.OpenSubKey(SettingsKey).GetValue("LastHex"))
+        Finally
+            form.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub FoldersAreSavedWhenTheSettingsTabIsLeftAndTheHistoryOnClose()
+        Dim form = Started()
+        form.tcOffice.SelectedTab = form.tcOffice_Settings
+        form.txtPathReadFrom.Text = "/tmp/typed in"
+        form.tcOffice.SelectedTab = form.tcOffice_Loader
+        Assert.Equal("/tmp/typed in", Registry.CurrentUser.OpenSubKey(SettingsKey).GetValue("CaliperInputFolder"))
+
+        form.cmdPolku.Items.Insert(0, "/tmp/b.hex")
+        form.txtPathWriteTo.Text = "/tmp/written"
+        form.Close()
+        Dim key = Registry.CurrentUser.OpenSubKey(SettingsKey)
+        Assert.Equal(("/tmp/b.hex;", "/tmp/written"), (key.GetValue("History"), key.GetValue("CaliperOutputFolder")))
+    End Sub
+
+    <Fact>
+    Public Sub TheTrayMenuListsTodaysReportsAndTheDocumentsMenuTheDocuments()
+        Dim report = Path.Combine(Application.StartupPath, "report")
+        Dim documents = Path.Combine(Application.StartupPath, "Documents")
+        Directory.CreateDirectory(report)
+        Directory.CreateDirectory(documents)
+        Dim today = Date.Now.ToString("ddMMyyyy")
+        File.WriteAllText(Path.Combine(report, "Report_A_" & today & ".pdf"), "")
+        File.WriteAllText(Path.Combine(documents, "manual.pdf"), "")
+        File.WriteAllText(Path.Combine(documents, "notes.txt"), "")
+        Dim form = Started()
+        Try
+            Assert.Equal({"manual.pdf", "notes.txt"}, form.ToolStripMenuItem1.DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text))
+            form.systemTrayMenu.Show(form, 0, 0)
+            Assert.Equal("[" & today.Substring(0, 2) & "." & today.Substring(2, 2) & "." & today.Substring(4) & "] Report_A_" & today & ".pdf",
+                         form.systemTrayMenuShowReport.DropDownItems(0).Text)
+            form.systemTrayMenu.Close()
+            Assert.False(form.systemTrayMenu.Visible)
+        Finally
+            form.Close()
+            Directory.Delete(report, True)
+            Directory.Delete(documents, True)
         End Try
     End Sub
 
@@ -91,27 +218,14 @@ Public Class FrmMainTests
         HclUI.moSettings.TallennaAsetukset(saved)
         Dim read = HclUI.moSettings.LueAsetukset()
         Assert.Equal(("/tmp/read here", "/tmp/write here", "a.hex;b.hex;"), (read.caliperInputFolder, read.caliperOutputFolder, read.History))
-        Registry.CurrentUser.DeleteSubKeyTree(SettingsKey, False)
     End Sub
 
     <Fact>
     Public Sub ThePortListNamesTheCalipersAdapter()
-        Dim devices = Path.Combine(Path.GetTempPath(), "hclui-tests-" & Guid.NewGuid().ToString("N"))
-        Environment.SetEnvironmentVariable("HCL_SERIAL_DEVICES", devices)
-        Dim dir = AppDomain.CurrentDomain.BaseDirectory
-        Do Until File.Exists(Path.Combine(dir, "stubs", "caliper", "caliper.sh"))
-            dir = Path.GetDirectoryName(dir)
-        Loop
-        Dim caliper = Process.Start(New ProcessStartInfo("bash", """" & Path.Combine(dir, "stubs", "caliper", "caliper.sh") & """ 8 " & devices & "-memory") With {.UseShellExecute = False})
+        StartCaliper(8)
         Dim form As New HclUI.frmMain()
-        Try
-            Pump(Function() File.Exists(Path.Combine(devices, "COM8")) And File.Exists("/dev/ttyUSB8"), 10)
-            form.muodostaSarjaporttiTaulukko(1, True)
-            form.muodostaSarjaporttiCombo(form.cmbSerialPort, "8", 0)
-            Assert.Equal("COM8 Lantevan Caliper", form.cmbSerialPort.Text)
-        Finally
-            Process.Start("kill", caliper.Id.ToString()).WaitForExit()
-            Environment.SetEnvironmentVariable("HCL_SERIAL_DEVICES", Nothing)
-        End Try
+        form.muodostaSarjaporttiTaulukko(1, True)
+        form.muodostaSarjaporttiCombo(form.cmbSerialPort, "8", 0)
+        Assert.Equal("COM8 Lantevan Caliper", form.cmbSerialPort.Text)
     End Sub
 End Class
