@@ -25,15 +25,6 @@ Public Class FrmMainTests
         Registry.CurrentUser.DeleteSubKeyTree(SettingsKey, False)
     End Sub
 
-    Private Shared Sub Pump(done As Func(Of Boolean), seconds As Integer)
-        Dim ending As Date = Date.Now.AddSeconds(seconds)
-        Do Until done()
-            Assert.True(Date.Now < ending, "timed out")
-            Application.DoEvents()
-            Thread.Sleep(20)
-        Loop
-    End Sub
-
     Private Shared Function Started() As HclUI.frmMain
         Dim form As New HclUI.frmMain()
         form.Show()
@@ -42,17 +33,8 @@ Public Class FrmMainTests
         Return form
     End Function
 
-    ''' <summary>The caliper stand-in on COM(port), its memory in work/memory, linked in the working folder.</summary>
     Private Function StartCaliper(port As Integer) As String
-        Dim memory = Path.Combine(work, "memory")
-        Dim dir = AppDomain.CurrentDomain.BaseDirectory
-        Do Until File.Exists(Path.Combine(dir, "stubs", "caliper", "caliper.sh"))
-            dir = Path.GetDirectoryName(dir)
-        Loop
-        caliper = Process.Start(New ProcessStartInfo("bash", """" & Path.Combine(dir, "stubs", "caliper", "caliper.sh") & """ " & port & " " & memory) With {.UseShellExecute = False})
-        Pump(Function() File.Exists(Path.Combine(work, "devices", "COM" & port)) And File.Exists("/dev/ttyUSB" & port) And File.Exists("COM" & port), 10)
-        Thread.Sleep(500)
-        Return memory
+        Return Harness.StartCaliper("", port, work, caliper)
     End Function
 
     <Fact>
@@ -170,6 +152,33 @@ Public Class FrmMainTests
             form.Close()
             Directory.Delete(report, True)
             Directory.Delete(documents, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ThePtlListButtonStartsLista()
+        ' Lista's build puts it in HclUI's build folder under report; here it is put beside the tests' HclUI.
+        Dim built = Path.Combine(Application.StartupPath, "..", "..", "..", "..", "src", "bin",
+                                 Path.GetFileName(Path.GetDirectoryName(Application.StartupPath)), "net48", "report")
+        Dim report = Path.Combine(Application.StartupPath, "report")
+        Directory.CreateDirectory(report)
+        For Each file In Directory.GetFiles(built)
+            IO.File.Copy(file, Path.Combine(report, Path.GetFileName(file)), True)
+        Next
+        Dim form = Started()
+        Try
+            form.tcOffice.SelectedTab = form.tcOffice_Settings
+            Dim boxes = Application.OpenForms.Count
+            form.btnPtlLista.PerformClick()
+            Assert.Equal(boxes, Application.OpenForms.Count)
+            Dim running = Function() Process.Start(New ProcessStartInfo("pgrep", "-f " & Path.Combine(report, "Lista.exe")) With {.UseShellExecute = False, .RedirectStandardOutput = True}).StandardOutput.ReadToEnd().Trim()
+            Pump(Function() running() <> "", 10)
+            For Each id In running().Split()
+                Process.GetProcessById(CInt(id)).Kill()
+            Next
+        Finally
+            form.Close()
+            Directory.Delete(report, True)
         End Try
     End Sub
 

@@ -677,7 +677,7 @@ Partial Public Class frmMain
     Private Sub btnPtlLista_Click(sender As Object, e As EventArgs) Handles btnPtlLista.Click
         Dim oInfo As New System.Diagnostics.ProcessStartInfo()
         Try
-            oInfo.FileName = """" & Application.StartupPath & "\report\lista.exe" & """"
+            oInfo.FileName = IO.Path.Combine(Application.StartupPath, "report", "Lista.exe")
             Dim proc() As Process
             proc = Process.GetProcessesByName("Lista")
             ' Exactly one running "Lista" is brought forward and sent Enter ("~" in SendKeys).

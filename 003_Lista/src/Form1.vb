@@ -13,7 +13,7 @@ Partial Public Class frmMain
     Friend WithEvents ToolStripButton1 As System.Windows.Forms.ToolStripButton
     Friend WithEvents OpenFileDialog1 As System.Windows.Forms.OpenFileDialog
     Friend WithEvents ToolStripButton3 As System.Windows.Forms.ToolStripButton
-    Friend WithEvents SerialPort1 As System.IO.Ports.SerialPort
+    Friend WithEvents SerialPort1 As WatchedSerialPort
     Friend WithEvents fpPtlLista As FarPoint.Win.Spread.FpSpread
     Friend WithEvents fpPtlLista_Sheet1 As FarPoint.Win.Spread.SheetView
     Friend WithEvents SaveFileDialog1 As System.Windows.Forms.SaveFileDialog
@@ -24,13 +24,6 @@ Partial Public Class frmMain
     Friend WithEvents ToolStripStatusLabel2 As System.Windows.Forms.ToolStripStatusLabel
     Friend WithEvents lblListanNimi As Label
     Friend WithEvents txtListanNimi As TextBox
-
-    Public Structure defSerialPort
-        Public com As String
-        Public rekisteri As String
-        Public fName As String
-        Public serialPortNumber As Integer
-    End Structure
 
 
 End Class

@@ -318,7 +318,7 @@ Partial Class frmMain
         Me.ToolStripButton1 = New System.Windows.Forms.ToolStripButton()
         Me.ToolStripButton3 = New System.Windows.Forms.ToolStripButton()
         Me.OpenFileDialog1 = New System.Windows.Forms.OpenFileDialog()
-        Me.SerialPort1 = New System.IO.Ports.SerialPort(Me.components)
+        Me.SerialPort1 = New WatchedSerialPort(Me.components)
         Me.fpPtlLista = New FarPoint.Win.Spread.FpSpread()
         Me.fpPtlLista_Sheet1 = New FarPoint.Win.Spread.SheetView()
         Me.SaveFileDialog1 = New System.Windows.Forms.SaveFileDialog()

@@ -158,7 +158,7 @@ Partial Public Class frmMain
             ' The string converts to a Char array, so the split is on either parenthesis.
             ' "MÄNTYTUKKI (11)" gives "11". With no "(", the result is empty and the row is
             ' skipped below.
-            strx = str.Split("()")(1)
+            strx = str.Split("()".ToCharArray())(1)
         End If
 
         haeRunkolaji = strx

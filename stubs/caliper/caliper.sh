@@ -6,8 +6,11 @@
 # The port is registered for the WMI stand-in in $HCL_SERIAL_DEVICES as a Prolific USB-to-Serial
 # adapter. It runs until it is stopped (SIGTERM or Ctrl-C).
 #
-#   caliper.sh build              builds ttymodem.so, the LD_PRELOAD library the program needs
-#   caliper.sh N MEMORY [LINKDIR] serves port COM<N>; LINKDIR defaults to the working folder
+# In its PTL-list mode (ptl first) the device end is served by ptl.py instead, which takes the
+# lists that Lista sends.
+#
+#   caliper.sh build                  builds ttymodem.so, the LD_PRELOAD library the program needs
+#   caliper.sh [ptl] N MEMORY [LINKDIR] serves port COM<N>; LINKDIR defaults to the working folder
 set -u
 here=$(cd "$(dirname "$0")" && pwd)
 lib="$here/ttymodem.so"
@@ -15,6 +18,8 @@ if [ ! -f "$lib" ] || [ "$here/ttymodem.c" -nt "$lib" ]; then
     gcc -shared -fPIC -O2 -o "$lib" "$here/ttymodem.c" -ldl || exit 1
 fi
 [ "${1:-}" = build ] && exit 0
+mode=kermit
+[ "${1:-}" = ptl ] && { mode=ptl; shift; }
 
 n=$1
 memory=$(mkdir -p "$2" && cd "$2" && pwd)
@@ -42,8 +47,13 @@ ln -sf "$(readlink "$line")" "/dev/ttyUSB$n" 2> /dev/null
 mkdir -p "$devices"
 echo "Prolific USB-to-Serial Comm Port (COM$n)" > "$devices/COM$n"
 
-kermit -H -B -l "$device" -b 9600 -C "set carrier-watch off, set flow none, set parity none,\
- set file names literal, set file type binary, set file patterns off, set transfer mode manual, set file collision overwrite, set file incomplete discard, set receive pathnames off,\
+if [ "$mode" = ptl ]; then
+    python3 "$here/ptl.py" "$device" "$memory" &
+else
+    kermit -H -B -l "$device" -b 9600 -C "set carrier-watch off, set flow none, set parity none,\
+ set file names literal, set file type binary, set file patterns off, set transfer mode manual,\
+ set file collision overwrite, set file incomplete discard, set receive pathnames off,\
  set send pathnames off, enable delete, cd $memory, server" > /dev/null 2>&1 < /dev/null &
+fi
 pids+=($!)
 wait "${pids[0]}"
