@@ -216,11 +216,15 @@ namespace Lantevan
             kermit = null;
         }
 
-        /// <summary>Runs job on the caliper, opening the port for it when the engine has not.</summary>
-        private T WithCaliper<T>(Func<T> job, T failed)
+        /// <summary>
+        /// Runs job on the caliper, opening the port for it when the engine has not. A failure of
+        /// the job is raised as error when one is given, else only logged; report raises a port
+        /// that can't be opened.
+        /// </summary>
+        private T WithCaliper<T>(Func<T> job, T failed, bool report = false, ErrorCodes? error = null)
         {
             bool opened = port == null;
-            if (opened && !OpenPort(false))
+            if (opened && !OpenPort(report))
                 return failed;
             try
             {
@@ -228,7 +232,10 @@ namespace Lantevan
             }
             catch (Exception ex)
             {
-                Log(ex.Message);
+                if (error.HasValue)
+                    Error(error.Value, ex.Message);
+                else
+                    Log(ex.Message);
                 return failed;
             }
             finally
@@ -246,6 +253,7 @@ namespace Lantevan
                 EraseCaliperMemory();
             EngineStatus = EngineState.lantevanEnabled;
             Engine(EngineEvents.Started);
+            pollTimer?.Dispose();
             pollTimer = new System.Windows.Forms.Timer { Interval = 1000 };
             pollTimer.Tick += (sender, e) => Poll();
             pollTimer.Start();
@@ -408,15 +416,12 @@ namespace Lantevan
                 return;
             }
             hexStop = false;
-            bool opened = port == null;
-            if (opened && !OpenPort(true))
-                return;
-            try
+            WithCaliper(() =>
             {
                 while (!kermit.Ping(1000, 0))
                 {
                     if (hexStop)
-                        return;
+                        return false;
                     Transfer(TransferState.WaitingConnect, 0);
                 }
                 try
@@ -428,21 +433,12 @@ namespace Lantevan
                     // The caliper answers so when it holds no software file.
                     Log(ex.Message);
                 }
-                if (kermit.SendFile(Path.GetFileName(path), File.ReadAllBytes(path), p => Transfer(TransferState.Receiving, p), () => hexStop))
-                {
-                    Log("Caliper software loaded: " + path);
-                    Transfer(TransferState.TransferReady, 100);
-                }
-            }
-            catch (Exception ex)
-            {
-                Error(ErrorCodes.CaliperUpdateError, ex.Message);
-            }
-            finally
-            {
-                if (opened)
-                    ClosePort();
-            }
+                if (!kermit.SendFile(Path.GetFileName(path), File.ReadAllBytes(path), p => Transfer(TransferState.Receiving, p), () => hexStop))
+                    return false;
+                Log("Caliper software loaded: " + path);
+                Transfer(TransferState.TransferReady, 100);
+                return true;
+            }, false, true, ErrorCodes.CaliperUpdateError);
         }
 
         private static Version VersionOf(List<string> lines)
