@@ -1,3 +1,4 @@
+using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
@@ -75,11 +76,16 @@ namespace Lantevan.Tests
         {
             using (var caliper = new Caliper(46))
             {
+                // A device with no name, listed before the adapter, is passed over.
+                File.WriteAllText(Path.Combine(Environment.GetEnvironmentVariable("HCL_SERIAL_DEVICES"), "COM1"), "");
                 var hcl = Caliper.Engine(0, out _, events);
                 Assert.True(hcl.StartEngine());
                 Caliper.Pump(() => hcl.CaliperStatus == Hcl.CaliperState.Connected, 10);
                 hcl.StopEngine();
                 Assert.Contains("Connected COM46", events);
+                string[] ports = null;
+                new lantevanLib_RegisteryHandling().GetSerialPorts_V001(ref ports);
+                Assert.Contains(ports, p => p.EndsWith("ttyUSB46"));
             }
         }
 

@@ -22,7 +22,8 @@ namespace Lantevan.Tests
         {
             string dir = Hqc.NewFolder();
             Hqc.Write(dir, "1#2#01012026000000_orig.010hqc", Hqc.Xml("M1", "Operator", 1, 2));
-            Hqc.Write(dir, "3#4#01012026000001_orig.010hqc", Hqc.Xml("M1", "Operator", 3, 4));
+            // A key written with leading zeros is still found in its own file.
+            Hqc.Write(dir, "3#4#01012026000001_orig.010hqc", Hqc.Xml("M1", "Operator", 3, 4).Replace("<StemKey>3<", "<StemKey>003<"));
             string virhe = "x";
 
             string result = hqc.mergeHQC_V001(dir, ref virhe, "*_orig.*");

@@ -32,6 +32,8 @@ public class lantevanLib_Adaptive
 
 	private List<defAdaptiivnen3> taulukko10;
 
+	private Dictionary<string, List<defAdaptiivnen3>> runkojenMittakohdat;
+
 	private List<string> data;
 	private List<defMittakohdat> suodatetut10cmLapimitat;
 
@@ -237,6 +239,7 @@ public class lantevanLib_Adaptive
 		taulukko8 = new List<defMittakohdat>();
 		taulukko9 = new List<defMittakohdat>();
 		taulukko10 = new List<defAdaptiivnen3>();
+		runkojenMittakohdat = new Dictionary<string, List<defAdaptiivnen3>>();
 		data = new List<string>();
 		suodatetut10cmLapimitat = new List<defMittakohdat>();
 		gAdaptiveSettings = default(defAdaptiivinenSettings);
@@ -409,7 +412,7 @@ public class lantevanLib_Adaptive
 					num = 0;
 					do
 					{
-						IEnumerable<XElement> obj = from log in enumerable2.Elements(XName.Get("LogMeasurement", "urn:skogforsk:stanford2010"))
+						IEnumerable<XElement> obj = from log in enumerable2.ElementAt(i - 1).Elements(XName.Get("LogMeasurement", "urn:skogforsk:stanford2010"))
 							where Operators.CompareString(InternalXmlHelper.get_AttributeValue(log, XName.Get("logMeasurementCategory", "")), array2[num], TextCompare: false) == 0
 							select log;
 						IEnumerable<XElement> diameters = from Diameters in obj.Elements(XName.Get("ControlLogDiameter", "urn:skogforsk:stanford2010"))
@@ -424,10 +427,10 @@ public class lantevanLib_Adaptive
 							item2.Lpm = Conversions.ToInteger(item.Value);
 							item2.rInd = 1;
 							item2.pInd = i;
-							// mkInd is a running counter shared by all three categories. Entries
-							// from different lists are paired by comparing this value.
-							item2.mkInd = array[0];
-							array[0] = checked(array[0] + 1);
+							// mkInd is a running counter of each category's own. Entries from
+							// different lists are paired by comparing this value.
+							item2.mkInd = array[num];
+							array[num] = checked(array[num] + 1);
 							if (num == 0)
 							{
 								M1A.Add(item2);
@@ -1218,7 +1221,7 @@ public class lantevanLib_Adaptive
 			int index = list[i];
 			defAdaptiivnen3 item = default(defAdaptiivnen3);
 			item = taulukko10[index];
-			item.mkFilter = filters.Filter_3;
+			item.mkFilter = filters.none;
 			taulukko10[index] = item;
 		}
 	}
@@ -1318,6 +1321,7 @@ public class lantevanLib_Adaptive
 		List<int> list10 = new List<int>();
 		List<int> list11 = new List<int>();
 		lantevanLib_StringAndNumberHandling stringAndNumberHandling = new lantevanLib_StringAndNumberHandling();
+		runkojenMittakohdat.Clear();
 		int num = checked(r.Count - 1);
 		for (int i = 0; i <= num; i = checked(i + 1))
 		{
@@ -1790,6 +1794,8 @@ public class lantevanLib_Adaptive
 					diametertable.Add(item13);
 				}
 			}
+			// Kept by stem key for addAdaptiveExtension, since taulukko10 is rebuilt for each stem.
+			runkojenMittakohdat[numero] = new List<defAdaptiivnen3>(taulukko10);
 		}
 	}
 
@@ -1864,7 +1870,8 @@ public class lantevanLib_Adaptive
 			return;
 		}
 		XmlSerializer xmlSerializer = new XmlSerializer(gAdaptiveSettings.GetType());
-		FileStream stream = new FileStream(filename, FileMode.Open);
+		// Closed also when the file can't be read.
+		using FileStream stream = new FileStream(filename, FileMode.Open);
 		lantevanLib_Adaptive lantevanLib_Adaptive = this;
 		object obj = xmlSerializer.Deserialize(stream);
 		lantevanLib_Adaptive.gAdaptiveSettings = ((obj == null) ? default(defAdaptiivinenSettings) : ((defAdaptiivinenSettings)obj));
@@ -1944,6 +1951,12 @@ public class lantevanLib_Adaptive
 					IEnumerable<XElement> enumerable2 = from logs in item.Elements(XName.Get("SingleTreeProcessedStem", "urn:skogforsk:stanford2010")).Elements(XName.Get("Log", "urn:skogforsk:stanford2010"))
 						select logs;
 					int num = 1;
+					// A stem that the adaptive mode did not process, as in the 10 cm mode, gets
+					// taulukko10.
+					if (!runkojenMittakohdat.TryGetValue(InternalXmlHelper.get_Value(item.Elements(XName.Get("StemKey", "urn:skogforsk:stanford2010"))), out List<defAdaptiivnen3> mittakohdat))
+					{
+						mittakohdat = taulukko10;
+					}
 					foreach (XElement item2 in enumerable2)
 					{
 						XElement xElement24 = new XElement(xElement21);
@@ -1957,7 +1970,7 @@ public class lantevanLib_Adaptive
 						foreach (XElement item3 in enumerable4)
 						{
 							InternalXmlHelper.set_Value(xElement24.Elements(XName.Get("LogLength", "http://www.lantevan.example")), InternalXmlHelper.get_Value(item3.Elements(XName.Get("LogLength", "urn:skogforsk:stanford2010"))));
-							foreach (defAdaptiivnen3 item4 in taulukko10)
+							foreach (defAdaptiivnen3 item4 in mittakohdat)
 							{
 								// Logs are matched to points by order: the n-th Log element gets
 								// the points whose Polkky is n.

@@ -58,16 +58,17 @@ namespace Lantevan
 
         protected internal int GetRandom_V001(int Min, int Max)
         {
-            // Lazy creation under a lock so parallel first calls share one Random instance.
+            // Lazy creation and every draw under a lock, since parallel calls share one Random
+            // instance.
             lock (rndInitLock)
             {
                 if (rnd == null)
                 {
                     rnd = new System.Random();
                 }
-            }
 
-            return rnd.Next(Min, Max);
+                return rnd.Next(Min, Max);
+            }
         }
     }
 }

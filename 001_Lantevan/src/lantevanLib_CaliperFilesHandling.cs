@@ -23,8 +23,8 @@ namespace Lantevan
 
             try
             {
-                // Read lines into StreamReader
-                StreamReader sr = new StreamReader(file);
+                // Read lines into StreamReader, closed also when a read fails
+                using StreamReader sr = new StreamReader(file);
 
                 // Read file to Lines list
                 do

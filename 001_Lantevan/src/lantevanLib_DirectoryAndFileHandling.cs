@@ -75,15 +75,17 @@ namespace Lantevan
                 for (int i = 0, loopTo = paths.Count() - 1; i <= loopTo; i++)
                 {
                     string newdir = path + paths[i];
+                    // A nested path listed first has already created its parent, whose files are
+                    // still copied.
                     if (!Directory.Exists(newdir))
                     {
                         Directory.CreateDirectory(newdir);
-                        string[] files = Directory.GetFiles(SourceFolder + paths[i], "*.*");
-                        foreach (var s1 in files)
-                        {
-                            var s2 = new FileInfo(s1);
-                            s2.CopyTo(newdir + @"\" + s2.Name);
-                        }
+                    }
+                    string[] files = Directory.GetFiles(SourceFolder + paths[i], "*.*");
+                    foreach (var s1 in files)
+                    {
+                        var s2 = new FileInfo(s1);
+                        s2.CopyTo(newdir + @"\" + s2.Name);
                     }
                 }
 
@@ -139,11 +141,11 @@ namespace Lantevan
                     }
                     else if (sz1 == sz2 & sz1 != 0L)
                     {
-                        var fs3 = new FileStream(FileName, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite);
+                        using var fs3 = new FileStream(FileName, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite);
                         var b = new byte[31];
                         bool haveX = false;
                         // On a file shorter than 30 bytes the negative Position throws, which
-                        // counts as an open/read failure (c).
+                        // counts as an open/read failure (c); the stream is closed all the same.
                         fs3.Position = fs3.Length - 30L;
                         fs3.Read(b, 0, 30);
                         fs3.Close();

@@ -115,10 +115,9 @@ namespace Lantevan
                     {
                         for (int indeksi3 = 0, loopTo2 = hqcFiles[indeksi2].stemKeys.Count - 1; indeksi3 <= loopTo2; indeksi3++)
                         {
-                            // Keys are matched as text. The number was turned into a long and
-                            // back, so a key written as "007" in a file is looked for as "7" and
-                            // does not match its own entry.
-                            if (Operators.CompareString(stemKey, hqcFiles[indeksi2].stemKeys[indeksi3], false) == 0)
+                            // Keys are matched as numbers, so a key written as "007" in a file
+                            // matches its own entry.
+                            if (Conversions.ToLong(hqcFiles[indeksi2].stemKeys[indeksi3]) == mergeTestiStemKey[indeksi].runkoNumero)
                             {
                                 // StemKey löytyy
                                 hqcTiedostoNimi = hqcFiles[indeksi2].hqcFile;
@@ -132,8 +131,7 @@ namespace Lantevan
 
                     }
                     // Nothing is merged for stems that live in the base file. hqcTiedostoNimi is
-                    // never left empty here when every key string matches its own file's entry,
-                    // since the keys were collected from those same files.
+                    // never left empty here, since the keys were collected from those same files.
                     if (Operators.CompareString(hqcTiedostoNimi, merge, false) != 0)
                     {
                             var single = new FileInfo(hqcTiedostoNimi);
@@ -258,7 +256,8 @@ namespace Lantevan
                                     }
                                     if (!w)
                                     {
-                                        MainHqc.Descendants(XName.Get("ProductDefinition", "urn:skogforsk:stanford2010")).LastOrDefault().AddAfterSelf(w2);
+                                        // With the objects, or after the products where the base has none.
+                                        (MainHqc.Descendants(XName.Get("ObjectDefinition", "urn:skogforsk:stanford2010")).LastOrDefault() ?? MainHqc.Descendants(XName.Get("ProductDefinition", "urn:skogforsk:stanford2010")).LastOrDefault()).AddAfterSelf(w2);
                                     }
                                 }
 

@@ -16,13 +16,15 @@ namespace Lantevan
 
             // Port lasketaan WMI moduleista
 
-            var searcher = new System.Management.ManagementObjectSearcher(@"root\CIMV2", "SELECT * FROM Win32_PnPEntity WHERE ConfigManagerErrorCode = 0");
+            using var searcher = new System.Management.ManagementObjectSearcher(@"root\CIMV2", "SELECT * FROM Win32_PnPEntity WHERE ConfigManagerErrorCode = 0");
             string Port = "";
             try
             {
-                foreach (System.Management.ManagementObject queryObj in searcher.Get())
+                using var devices = searcher.Get();
+                foreach (System.Management.ManagementObject queryObj in devices)
                 {
-                    if (queryObj["Caption"].ToString().Contains("(COM") & queryObj["Description"].ToString().Contains(FriendlyName))
+                    // A device without a Caption or Description is passed over.
+                    if (Convert.ToString(queryObj["Caption"]).Contains("(COM") & Convert.ToString(queryObj["Description"]).Contains(FriendlyName))
                     {
                         string[] split = queryObj["Caption"].ToString().Split(new[] { '(', ')' });
                         for (int i = 0, loopTo = split.Count() - 1; i <= loopTo; i++)
@@ -53,7 +55,7 @@ namespace Lantevan
             return Port;
         }
 
-        protected internal void GetSerialPorts_V001(string[] ports)
+        protected internal void GetSerialPorts_V001(ref string[] ports)
         {
             ports = System.IO.Ports.SerialPort.GetPortNames();
         }

@@ -37,7 +37,7 @@ namespace System.Management
         }
     }
 
-    public class ManagementObjectCollection : IEnumerable
+    public class ManagementObjectCollection : IEnumerable, IDisposable
     {
         private readonly List<ManagementObject> objects;
 
@@ -49,9 +49,11 @@ namespace System.Management
         public int Count => objects.Count;
 
         public IEnumerator GetEnumerator() => objects.GetEnumerator();
+
+        public void Dispose() { }
     }
 
-    public class ManagementObjectSearcher
+    public class ManagementObjectSearcher : IDisposable
     {
         private readonly string query;
 
@@ -73,15 +75,16 @@ namespace System.Management
                 string name = File.ReadAllText(file).Trim();
                 var properties = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase)
                 {
-                    ["Name"] = name,
-                    ["Caption"] = name,
+                    // A device registered with no name has neither, as some do in WMI.
+                    ["Name"] = name == "" ? null : name,
+                    ["Caption"] = name == "" ? null : name,
                     ["Description"] = Regex.Replace(name, @"\s*\(COM\d+\)$", ""),
                     ["DeviceID"] = @"USB\VID_067B&PID_2303\" + Path.GetFileName(file),
                     ["ConfigManagerErrorCode"] = 0u,
                 };
                 if (where.Groups[1].Success)
                 {
-                    string value = properties.TryGetValue(where.Groups[1].Value, out object v) ? v.ToString() : "";
+                    string value = properties.TryGetValue(where.Groups[1].Value, out object v) ? Convert.ToString(v) : "";
                     string pattern = where.Groups[2].Value == "=" ? Regex.Escape(where.Groups[3].Value) : Regex.Escape(where.Groups[3].Value).Replace("%", ".*").Replace("_", ".");
                     if (!Regex.IsMatch(value, "^" + pattern + "$", RegexOptions.IgnoreCase))
                         continue;
@@ -90,5 +93,7 @@ namespace System.Management
             }
             return new ManagementObjectCollection(devices);
         }
+
+        public void Dispose() { }
     }
 }
