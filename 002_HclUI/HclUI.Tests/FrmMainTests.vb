@@ -90,6 +90,19 @@ Public Class FrmMainTests
             form.tcOffice.SelectedTab = form.tcOffice_Caliper
             Assert.StartsWith("Sarjaporttia ei voi avata,", form.ToolStripStatusLabel2.Text)
             Assert.Equal("Start", form.btnStart.Text)
+
+            ' An engine library that can't be read stops the start with the reason in the log.
+            form.CheckBox3.Checked = True
+            Dim dll = Path.Combine(Application.StartupPath, "LantevanHcl.dll")
+            File.Move(dll, dll & ".away")
+            Try
+                form.tcOffice.SelectedTab = form.tcOffice_Settings
+                form.tcOffice.SelectedTab = form.tcOffice_Caliper
+            Finally
+                File.Move(dll & ".away", dll)
+            End Try
+            Assert.Contains("LantevanHcl.dll", form.TextBox1.Text)
+            Assert.Equal("Start", form.btnStart.Text)
         Finally
             form.Close()
         End Try
@@ -125,9 +138,12 @@ Public Class FrmMainTests
 
         form.cmdPolku.Items.Insert(0, "/tmp/b.hex")
         form.txtPathWriteTo.Text = "/tmp/written"
+        form.txtPathReadFromAuditor.Text = "/tmp/auditor in"
+        form.txtPathWriteToAuditor.Text = "/tmp/auditor out"
         form.Close()
         Dim key = Registry.CurrentUser.OpenSubKey(SettingsKey)
         Assert.Equal(("/tmp/b.hex;", "/tmp/written"), (key.GetValue("History"), key.GetValue("CaliperOutputFolder")))
+        Assert.Equal(("/tmp/auditor in", "/tmp/auditor out"), (key.GetValue("CaliperControl_InputFolder"), key.GetValue("CaliperControl_OutputFolder")))
     End Sub
 
     <Fact>

@@ -171,7 +171,8 @@ Public NotInheritable Class DeviceHelper
             Dim sp As String
             Dim sijaint As Integer
 
-            For Each queryObj As ManagementObject In sarjaportinTiedot.Get
+            Dim laitteet As ManagementObjectCollection = sarjaportinTiedot.Get
+            For Each queryObj As ManagementObject In laitteet
                 sp = queryObj("Name").ToString  'DeviceName - Description & port name
                 ' For "Prolific USB-to-Serial Comm Port (COM5)", Mid from the "(" + 1 gives
                 ' "COM5)", and dropping the last character gives "COM5".
@@ -199,6 +200,8 @@ Public NotInheritable Class DeviceHelper
                     Next
                 End If
             Next
+            laitteet.Dispose()
+            sarjaportinTiedot.Dispose()
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
@@ -226,7 +229,7 @@ Public NotInheritable Class DeviceHelper
         Try
             ' Only an exception clears makeChanges. If the key is missing, OpenSubKey returns
             ' Nothing without throwing, and makeChanges stays True.
-            My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\COM Name Arbiter", True)
+            My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\COM Name Arbiter", True)?.Close()
         Catch ex As Exception
             makeChanges = False
             errortext = ex.Message
@@ -387,6 +390,8 @@ Public NotInheritable Class DeviceHelper
                                             End Using
                                         Catch ex As Exception
                                             MsgBox("2. Error changing seial port number" & vbCrLf & ex.Message)
+                                            ' The device keeps its port: no number is reserved and it isn't restarted.
+                                            Exit For
                                         End Try
                                     Else
                                         'Debug mode!

@@ -141,8 +141,8 @@ Partial Public Class frmMain
         ' The combo index maps to serialports only because muodostaSarjaporttiCombo adds exactly
         ' one item per entry, in list order. Only the digit part is stored.
         If cmbSerialPort.SelectedIndex > -1 Then settings.serialPort = serialports(cmbSerialPort.SelectedIndex).rekisteri
-        settings.caliperControl_InputFolder = txtPathReadFrom.Text
-        settings.caliperControl_OutputFolder = txtPathWriteTo.Text
+        settings.caliperControl_InputFolder = txtPathReadFromAuditor.Text
+        settings.caliperControl_OutputFolder = txtPathWriteToAuditor.Text
         settings.caliperInputFolder = txtPathReadFrom.Text
         settings.caliperOutputFolder = txtPathWriteTo.Text
         settings.caliperApplicationFileFolder = TextBox3.Text
@@ -196,10 +196,9 @@ Partial Public Class frmMain
         'TEMP------------------------------------------------------------------------------------------
         Dim SettingsSaver As New XmlSerializer(CaliperSettings.GetType) 'First declare a Serializer
 
-        Dim TextReader As New System.IO.FileStream(Application.StartupPath & "\" & "CaliperSettings.xml", System.IO.FileMode.Open)
-
-        CaliperSettings = SettingsSaver.Deserialize(TextReader) 'Read the Xml saved file containing our settings
-        TextReader.Close() 'Close the reading stream
+        Using TextReader As New System.IO.FileStream(Application.StartupPath & "\" & "CaliperSettings.xml", System.IO.FileMode.Open)
+            CaliperSettings = SettingsSaver.Deserialize(TextReader) 'Read the Xml saved file containing our settings
+        End Using 'Closes the reading stream, also when the file can't be read
         ' The file must exist in the startup folder, since FileMode.Open throws otherwise.
         ' SaveSettingsToCaliper comes last, so every property is set before the write.
         With CaliperSettings
@@ -292,7 +291,9 @@ Partial Public Class frmMain
                 Do
                     ' Drops one character at a time until the text fits the combo width. Empty
                     ' text measures zero width and ends the loop.
-                    sizeF = sender.CreateGraphics().MeasureString(teksti, sender.Font)
+                    Using g As Graphics = sender.CreateGraphics()
+                        sizeF = g.MeasureString(teksti, sender.Font)
+                    End Using
 
                     If sizeF.Width > sender.Width Then
                         teksti = teksti.Substring(0, Len(teksti) - 1)
@@ -495,11 +496,11 @@ Partial Public Class frmMain
         Try
             If ListBox1.SelectedIndex = -1 Then Exit Sub
             Dim fi As String = System.IO.Path.GetFileName(ListBox1.Items(ListBox1.SelectedIndex).ToString)
-            ' Copies into the read folder under the same name, overwriting any earlier copy. Any
-            ' failure is ignored.
+            ' Copies into the read folder under the same name, overwriting any earlier copy. A
+            ' failure is shown.
             IO.File.Copy(ListBox1.Items(ListBox1.SelectedIndex).ToString, txtPathReadFrom.Text & "\" & fi, True)
-        Catch
-
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, Me.Text)
         End Try
     End Sub
 

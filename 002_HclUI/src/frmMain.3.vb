@@ -37,7 +37,7 @@ Partial Public Class frmMain
                 Process.Start(tiedosto)
             End If
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Critical, Me.Text)
         End Try
     End Sub
 

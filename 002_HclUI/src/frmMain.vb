@@ -396,12 +396,13 @@ Partial Public Class frmMain
         ToolStripStatusLabel2.Text = ""
         SaveSimulatorFile()
         initDLL()
-        ' Stays Nothing if GetVersionInfo throws. The log line below still reads it.
+        ' If the engine library can't be read, initialization fails with the reason in the log.
         Dim FileVersionInfo As FileVersionInfo = Nothing
         Try
             FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(Application.StartupPath + "\LantevanHcl.dll")
         Catch ex As Exception
-
+            SetText("0;;" & ex.Message)
+            Return success
         End Try
 
         If Hcl.InitializationSettings.IsCaliperSimulationEnabled = True Then SetText("0;;Simulator initialized")

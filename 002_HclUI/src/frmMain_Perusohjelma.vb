@@ -52,6 +52,6 @@ Partial Public Class frmMain
 
     ' Kermit
 
-    Public Declare Function SetForegroundWindow Lib "user32" (ByVal hwnd As Long) As Long
+    Public Declare Function SetForegroundWindow Lib "user32" (ByVal hwnd As IntPtr) As Boolean
 
 End Class
