@@ -137,6 +137,9 @@ Public Class FrmMainTests
     <Fact>
     Public Sub ARefusedListAndASilentLineGiveTheirMessages()
         Dim form = Started()
+        ' A row ticked before any list was opened has nothing to send.
+        form.fpPtlLista.Sheets(0).Cells(1, 0).Value = True
+        Assert.Equal("", Answered(Sub() form.ToolStripButton3.PerformClick()))
         form.luePtlLista(StandardList(), False)
         Assert.Contains("Tarkista onko kaapeli kytketty", Answered(Sub() form.ToolStripButton3.PerformClick()))
         StartCaliper(72)

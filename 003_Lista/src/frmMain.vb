@@ -186,10 +186,11 @@ Partial Public Class frmMain
                     Dim ptltype As String
                     Dim ptl_RL As String
                     Dim ptlNimi As String
-                    ptl = sheet.Cells(row, 1).Value.ToString()
-                    ptltype = sheet.Cells(row, 2).Value.ToString()
-                    ptl_RL = sheet.Cells(row, 3).Value.ToString()
-                    ptlNimi = sheet.Cells(row, 4).Value.ToString()
+                    ' A cell never filled reads as "", so such a row is skipped.
+                    ptl = Convert.ToString(sheet.Cells(row, 1).Value)
+                    ptltype = Convert.ToString(sheet.Cells(row, 2).Value)
+                    ptl_RL = Convert.ToString(sheet.Cells(row, 3).Value)
+                    ptlNimi = Convert.ToString(sheet.Cells(row, 4).Value)
                     ptl = Mid(ptl, 1, 3)
                     ptltype = haeRunkolaji(ptltype)
                     ptl_RL = Mid(ptl_RL, 1, 3)
@@ -297,7 +298,9 @@ Partial Public Class frmMain
                         Application.DoEvents()
                     Loop Until lncount >= outxx.Length
                 Catch ex As Exception
-
+                    ' The write failed: the reason is shown and no answer is waited for.
+                    MsgBox(ex.Message, MsgBoxStyle.Critical, "Siirto")
+                    TelineTavu = "N"
                 End Try
 
                 'odotetaan muutama sekunti vastausta ennen kun keskeytetään vastaus looppi
