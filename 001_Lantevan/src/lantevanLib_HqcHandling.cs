@@ -108,7 +108,6 @@ namespace Lantevan
                 for (int indeksi = 0, loopTo = mergeTestiStemKey.Count - 1; indeksi <= loopTo; indeksi++)
                 {
                     string hqcTiedostoNimi = "";
-                    string stemKey = Conversions.ToString(mergeTestiStemKey[indeksi].runkoNumero);
                     // The break only leaves the inner loop, so when several files hold the same
                     // stem key, the last such file in hqcFiles order is the one chosen.
                     for (int indeksi2 = 0, loopTo1 = hqcFiles.Count - 1; indeksi2 <= loopTo1; indeksi2++)
