@@ -249,7 +249,7 @@ public class lantevanLib_Adaptive
 
 	public string getVersion()
 	{
-		return "0.4.0";
+		return VERSIO;
 	}
 
 	private int adaptive_getMkKpl(int pituus_cm)
@@ -257,7 +257,7 @@ public class lantevanLib_Adaptive
 		// Number of full 100 cm steps before the last point of a log, e.g. 430 cm gives
 		// floor(429.5 / 100) = 4 and exactly 400 cm gives 3, so the last point never falls on the
 		// log end.
-		return (int)Math.Floor(((double)pituus_cm - 0.5) / 100.0);
+		return (int)Math.Floor((pituus_cm - 0.5) / 100.0);
 	}
 
 	/// <summary>
@@ -268,14 +268,14 @@ public class lantevanLib_Adaptive
 	private int adaptive_getViimMK(int pituus_cm)
 	{
 		int result = 0;
-		int num = (int)Math.Round(Math.Floor((double)pituus_cm / 100.0) * 100.0);
-		if (num != pituus_cm)
+		int metrit = (int)Math.Round(Math.Floor(pituus_cm / 100.0) * 100.0);
+		if (metrit != pituus_cm)
 		{
-			result = checked(num + Conversions.ToInteger(Math.Floor(((double)pituus_cm - (double)num) / 2.0)));
+			result = checked(metrit + Conversions.ToInteger(Math.Floor((pituus_cm - metrit) / 2.0)));
 		}
 		else
 		{
-			result = checked(num - 50);
+			result = checked(metrit - 50);
 		}
 		return result;
 	}
@@ -300,7 +300,7 @@ public class lantevanLib_Adaptive
 		}
 		else
 		{
-			result = checked(Mittauskohta * MittauskohtienVali + Conversions.ToInteger((double)MittauskohtienVali / 2.0));
+			result = checked(Mittauskohta * MittauskohtienVali + Conversions.ToInteger(MittauskohtienVali / 2.0));
 		}
 		return result;
 	}
@@ -314,21 +314,21 @@ public class lantevanLib_Adaptive
 	{
 		int result = 0;
 		// The loop looks at consecutive pairs, so it stops one entry before the end.
-		int num = checked(taulukko.Count - 2);
+		int viimeinenPari = checked(taulukko.Count - 2);
 		int i;
-		for (i = 0; i <= num; i = checked(i + 1))
+		for (i = 0; i <= viimeinenPari; i = checked(i + 1))
 		{
 			if (mk >= taulukko[i].mk & mk < taulukko[checked(i + 1)].mk)
 			{
-				int mk2 = taulukko[i].mk;
-				int mk3 = taulukko[checked(i + 1)].mk;
-				int num5 = 0;
+				int alaMk = taulukko[i].mk;
+				int ylaMk = taulukko[checked(i + 1)].mk;
+				int siirto = 0;
 				// Interpolation is only done when both neighbours are within 10 cm. A wider gap
 				// returns -1 here, which becomes 0 below.
-				if (checked(mk - mk2 <= 10 & mk3 - mk <= 10))
+				if (checked(mk - alaMk <= 10 & ylaMk - mk <= 10))
 				{
-					num5 = mk % 10;
-					result = checked((int)Math.Round((double)taulukko[i].lpm - (double)(taulukko[i].lpm - taulukko[checked(i + 1)].lpm) / 10.0 * (double)num5));
+					siirto = mk % 10;
+					result = checked((int)Math.Round(taulukko[i].lpm - (taulukko[i].lpm - taulukko[i + 1].lpm) / 10.0 * siirto));
 					break;
 				}
 				result = -1;
@@ -355,33 +355,28 @@ public class lantevanLib_Adaptive
 	private void lueRawData(ref List<defMittakohdat> rawData, XDocument doc, string stemNumber, int startPoint, int endPoint, int askel)
 	{
 		rawData.Clear();
-		IEnumerable<XElement> enumerable = from stem in doc.Descendants(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("Extension", "urn:skogforsk:stanford2010")).Elements(XName.Get("Ponsse", "http://www.ponsse.com"))
+		IEnumerable<XElement> runko = from stem in doc.Descendants(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("Extension", "urn:skogforsk:stanford2010")).Elements(XName.Get("Ponsse", "http://www.ponsse.com"))
 			.Elements(XName.Get("HarvestingQualityRawMeasurementsExtension", "http://www.ponsse.com"))
 			.Elements(XName.Get("Stems", "http://www.ponsse.com"))
 			.Elements(XName.Get("HarvestingQualityRawMeasurementsStemData", "http://www.ponsse.com"))
 			where Operators.CompareString(InternalXmlHelper.get_Value(stem.Elements(XName.Get("StemKey", "http://www.ponsse.com"))), stemNumber, TextCompare: false) == 0
 			select stem;
-		_ = InternalXmlHelper.get_Value(enumerable.Elements(XName.Get("RawDiameters", "http://www.ponsse.com")).Elements(XName.Get("DiameterMeasuredStartHeight", "http://www.ponsse.com")));
-		_ = InternalXmlHelper.get_Value(enumerable.Elements(XName.Get("RawDiameters", "http://www.ponsse.com")).Elements(XName.Get("DiameterMeasuredEndHeight", "http://www.ponsse.com")));
-		IEnumerable<XElement> enumerable2 = from Diameters in enumerable.Elements(XName.Get("RawDiameters", "http://www.ponsse.com")).Elements(XName.Get("DiameterValue", "http://www.ponsse.com"))
+		IEnumerable<XElement> keskiarvot = from Diameters in runko.Elements(XName.Get("RawDiameters", "http://www.ponsse.com")).Elements(XName.Get("DiameterValue", "http://www.ponsse.com"))
 			where Operators.CompareString(InternalXmlHelper.get_AttributeValue(Diameters, XName.Get("diameterMeasurementCategory", "")), "Average", TextCompare: false) == 0
 			select Diameters;
-		foreach (XElement item in from Diameters in enumerable2
-			select Diameters)
+		foreach (XElement item in keskiarvot)
 		{
-			int num = 0;
-			int num2 = 0;
-			num2 = Conversions.ToInteger(InternalXmlHelper.get_AttributeValue(item, XName.Get("diameterPosition", "")));
-			num = Conversions.ToInteger(item.Value);
+			int mk = Conversions.ToInteger(InternalXmlHelper.get_AttributeValue(item, XName.Get("diameterPosition", "")));
+			int lpm = Conversions.ToInteger(item.Value);
 			// With askel 10, positions 0, 10, 20 and so on are kept, and 15 is dropped.
-			if (num2 % askel == 0)
+			if (mk % askel == 0)
 			{
-				defMittakohdat item2 = new defMittakohdat
+				defMittakohdat mittakohta = new defMittakohdat
 				{
-					mk = num2,
-					lpm = num
+					mk = mk,
+					lpm = lpm
 				};
-				rawData.Add(item2);
+				rawData.Add(mittakohta);
 			}
 		}
 	}
@@ -392,61 +387,59 @@ public class lantevanLib_Adaptive
 	/// </summary>
 	private void muodostaM_taulukot(XDocument doc, string stemNumber)
 	{
-		int[] array = new int[3];
-		string[] array2 = new string[3] { "Machine", "Operator", "Auditor" };
-		int num = 0;
+		int[] mkIndeksit = new int[3];
+		string[] kategoriat = new string[3] { "Machine", "Operator", "Auditor" };
+		int kategoria = 0;
 		M1A.Clear();
 		M2A.Clear();
 		M3A.Clear();
-		IEnumerable<XElement> enumerable = from stem in doc.Descendants(XName.Get("Stem", "urn:skogforsk:stanford2010"))
+		IEnumerable<XElement> runko = from stem in doc.Descendants(XName.Get("Stem", "urn:skogforsk:stanford2010"))
 			where Operators.CompareString(InternalXmlHelper.get_Value(stem.Elements(XName.Get("StemKey", "urn:skogforsk:stanford2010"))), stemNumber, TextCompare: false) == 0
 			select stem;
 		checked
 		{
-			if (enumerable.Any())
+			if (runko.Any())
 			{
-				IEnumerable<XElement> enumerable2 = enumerable.Elements(XName.Get("SingleTreeProcessedStem", "urn:skogforsk:stanford2010")).Elements(XName.Get("Log", "urn:skogforsk:stanford2010"));
-				int num2 = enumerable2.Count();
-				for (int i = 1; i <= num2; i++)
+				IEnumerable<XElement> polkyt = runko.Elements(XName.Get("SingleTreeProcessedStem", "urn:skogforsk:stanford2010")).Elements(XName.Get("Log", "urn:skogforsk:stanford2010"));
+				int polkkyKpl = polkyt.Count();
+				for (int i = 1; i <= polkkyKpl; i++)
 				{
-					num = 0;
+					kategoria = 0;
 					do
 					{
-						IEnumerable<XElement> obj = from log in enumerable2.ElementAt(i - 1).Elements(XName.Get("LogMeasurement", "urn:skogforsk:stanford2010"))
-							where Operators.CompareString(InternalXmlHelper.get_AttributeValue(log, XName.Get("logMeasurementCategory", "")), array2[num], TextCompare: false) == 0
+						IEnumerable<XElement> mittaukset = from log in polkyt.ElementAt(i - 1).Elements(XName.Get("LogMeasurement", "urn:skogforsk:stanford2010"))
+							where Operators.CompareString(InternalXmlHelper.get_AttributeValue(log, XName.Get("logMeasurementCategory", "")), kategoriat[kategoria], TextCompare: false) == 0
 							select log;
-						IEnumerable<XElement> diameters = from Diameters in obj.Elements(XName.Get("ControlLogDiameter", "urn:skogforsk:stanford2010"))
+						IEnumerable<XElement> diameters = from Diameters in mittaukset.Elements(XName.Get("ControlLogDiameter", "urn:skogforsk:stanford2010"))
 							where Operators.CompareString(InternalXmlHelper.get_AttributeValue(Diameters, XName.Get("diameterMeasurementCategory", "")), "Average", TextCompare: false) == 0
 							select Diameters;
-						IEnumerable<XElement> enumerable3 = from ControlLogDiameters in diameters
-							select ControlLogDiameters;
-						foreach (XElement item in enumerable3)
+						foreach (XElement item in diameters)
 						{
-							defMKAdaptiivinen2 item2 = default(defMKAdaptiivinen2);
-							item2.Mk = Conversions.ToInteger(InternalXmlHelper.get_AttributeValue(item, XName.Get("diameterPosition", "")));
-							item2.Lpm = Conversions.ToInteger(item.Value);
-							item2.rInd = 1;
-							item2.pInd = i;
+							defMKAdaptiivinen2 mittaus = default(defMKAdaptiivinen2);
+							mittaus.Mk = Conversions.ToInteger(InternalXmlHelper.get_AttributeValue(item, XName.Get("diameterPosition", "")));
+							mittaus.Lpm = Conversions.ToInteger(item.Value);
+							mittaus.rInd = 1;
+							mittaus.pInd = i;
 							// mkInd is a running counter of each category's own. Entries from
 							// different lists are paired by comparing this value.
-							item2.mkInd = array[num];
-							array[num] = checked(array[num] + 1);
-							if (num == 0)
+							mittaus.mkInd = mkIndeksit[kategoria];
+							mkIndeksit[kategoria] = checked(mkIndeksit[kategoria] + 1);
+							if (kategoria == 0)
 							{
-								M1A.Add(item2);
+								M1A.Add(mittaus);
 							}
-							if (num == 1)
+							if (kategoria == 1)
 							{
-								M2A.Add(item2);
+								M2A.Add(mittaus);
 							}
-							if (num == 2)
+							if (kategoria == 2)
 							{
-								M3A.Add(item2);
+								M3A.Add(mittaus);
 							}
 						}
-						num = checked(num + 1);
+						kategoria = checked(kategoria + 1);
 					}
-					while (num <= 2);
+					while (kategoria <= 2);
 				}
 			}
 		}
@@ -478,142 +471,142 @@ public class lantevanLib_Adaptive
 	/// </summary>
 	protected internal void muodostaTasavalisetMittakohdat(ref List<defHCL3_runko> r, List<defHCL3_polkky> p, int rInd, int vali, ref List<defMittakohdat> diametertable, bool simulator)
 	{
-		List<defAdaptiivnen3> list = new List<defAdaptiivnen3>();
-		List<defAdaptiivnen3> list2 = new List<defAdaptiivnen3>();
-		list.Clear();
-		list2.Clear();
-		int num = 0;
-		int num2 = 1;
-		int num3 = -1;
-		List<int> list3 = new List<int>();
-		list3.Clear();
+		List<defAdaptiivnen3> vakioPisteet = new List<defAdaptiivnen3>();
+		List<defAdaptiivnen3> lisaPisteet = new List<defAdaptiivnen3>();
+		vakioPisteet.Clear();
+		lisaPisteet.Clear();
+		int edellistenPituus = 0;
+		int polkky = 1;
+		int edellinenRunko = -1;
+		List<int> pituudet = new List<int>();
+		pituudet.Clear();
 		int num4 = checked(p.Count - 1);
 		for (int i = 0; i <= num4; i = checked(i + 1))
 		{
 			if (r[rInd].RunkoInd == p[i].RunkoInd)
 			{
 				int pituus_cm = p[i].wMotoPituus_cm;
-				int num5 = 0;
-				int num6 = adaptive_getMkKpl(pituus_cm);
-				int num7 = 0;
-				defAdaptiivnen3 item = default(defAdaptiivnen3);
-				// num holds the summed length of earlier logs of this stem, so num5 + num is the
-				// position along the stem.
-				num3 = p[i].RunkoInd;
-				for (int j = 0; j <= num6; j = checked(j + 1))
+				int mkPolkky = 0;
+				int mkKpl = adaptive_getMkKpl(pituus_cm);
+				int lapimitta = 0;
+				defAdaptiivnen3 piste = default(defAdaptiivnen3);
+				// edellistenPituus holds the summed length of earlier logs of this stem, so mkPolkky +
+				// edellistenPituus is the position along the stem.
+				edellinenRunko = p[i].RunkoInd;
+				for (int j = 0; j <= mkKpl; j = checked(j + 1))
 				{
-					if (j < num6)
+					if (j < mkKpl)
 					{
-						num5 = adaptive_laskeMittausKohta(j, 100, p[i].iTyvi, "0", num2);
-						num7 = adaptive_getDiameter(checked(num5 + num), diametertable);
+						mkPolkky = adaptive_laskeMittausKohta(j, 100, p[i].iTyvi, "0", polkky);
+						lapimitta = adaptive_getDiameter(checked(mkPolkky + edellistenPituus), diametertable);
 					}
 					else
 					{
-						num5 = adaptive_getViimMK(pituus_cm);
-						num7 = adaptive_getDiameter(checked(num5 + num), diametertable);
+						mkPolkky = adaptive_getViimMK(pituus_cm);
+						lapimitta = adaptive_getDiameter(checked(mkPolkky + edellistenPituus), diametertable);
 					}
-					item.mkRunko = checked(num5 + num);
-					item.mkPolkky = num5;
-					item.Polkky = num2;
-					item.lpm = num7;
-					item.mkTyyppi = eMkTyypit.Standard;
-					item.mkRule = rules.standard;
-					list.Add(item);
+					piste.mkRunko = checked(mkPolkky + edellistenPituus);
+					piste.mkPolkky = mkPolkky;
+					piste.Polkky = polkky;
+					piste.lpm = lapimitta;
+					piste.mkTyyppi = eMkTyypit.Standard;
+					piste.mkRule = rules.standard;
+					vakioPisteet.Add(piste);
 				}
-				list3.Add(pituus_cm);
-				num = checked(num + pituus_cm);
+				pituudet.Add(pituus_cm);
+				edellistenPituus = checked(edellistenPituus + pituus_cm);
 			}
 			// Log numbering restarts at 1 for each stem and counts up while the stems match.
-			if (num3 == p[i].RunkoInd)
+			if (edellinenRunko == p[i].RunkoInd)
 			{
-				num2 = checked(num2 + 1);
+				polkky = checked(polkky + 1);
 			}
-			if (num3 != p[i].RunkoInd)
+			if (edellinenRunko != p[i].RunkoInd)
 			{
-				num2 = 1;
+				polkky = 1;
 			}
 		}
-		int num12 = 0;
-		int num13 = list3[0];
-		int num14 = 0;
+		int polkkyInd = 0;
+		int polkynLoppu = pituudet[0];
+		int polkynAlku = 0;
 		int num15 = checked(r[rInd].wMotoTaulukkoMk.Count() - 1);
 		for (int i = 0; i <= num15; i = checked(i + 1))
 		{
-			defAdaptiivnen3 item2 = default(defAdaptiivnen3);
-			int num16 = r[rInd].wMotoTaulukkoMk[i];
+			defAdaptiivnen3 lisaPiste = default(defAdaptiivnen3);
+			int mkRunko = r[rInd].wMotoTaulukkoMk[i];
 			int lpm = r[rInd].wMotoTaulukkoLpm[i];
 			// Moves to the next log once the stem position passes the end of the current one.
-			// num14 is that log's start, so mkPolkky is measured from the start of the log.
-			if (num16 > num13 & num12 < checked(list3.Count - 1))
+			// polkynAlku is that log's start, so mkPolkky is measured from the start of the log.
+			if (mkRunko > polkynLoppu & polkkyInd < checked(pituudet.Count - 1))
 			{
-				num14 = checked(num14 + list3[num12]);
-				num12 = checked(num12 + 1);
-				num13 = checked(num13 + list3[num12]);
+				polkynAlku = checked(polkynAlku + pituudet[polkkyInd]);
+				polkkyInd = checked(polkkyInd + 1);
+				polkynLoppu = checked(polkynLoppu + pituudet[polkkyInd]);
 			}
-			item2.mkRunko = num16;
-			item2.mkPolkky = checked(num16 - num14);
-			item2.Polkky = checked(num12 + 1);
-			item2.lpm = lpm;
-			item2.mkTyyppi = eMkTyypit.Other;
-			item2.mkRule = rules.cm10;
-			bool flag = false;
-			foreach (defAdaptiivnen3 item3 in list)
+			lisaPiste.mkRunko = mkRunko;
+			lisaPiste.mkPolkky = checked(mkRunko - polkynAlku);
+			lisaPiste.Polkky = checked(polkkyInd + 1);
+			lisaPiste.lpm = lpm;
+			lisaPiste.mkTyyppi = eMkTyypit.Other;
+			lisaPiste.mkRule = rules.cm10;
+			bool loytyi = false;
+			foreach (defAdaptiivnen3 vakioPiste in vakioPisteet)
 			{
-				if (item3.Polkky == item2.Polkky & item3.mkPolkky == item2.mkPolkky)
+				if (vakioPiste.Polkky == lisaPiste.Polkky & vakioPiste.mkPolkky == lisaPiste.mkPolkky)
 				{
-					flag = true;
+					loytyi = true;
 					break;
 				}
 			}
-			if (!flag)
+			if (!loytyi)
 			{
-				list2.Add(item2);
+				lisaPisteet.Add(lisaPiste);
 			}
 		}
 		taulukko10.Clear();
-		taulukko10.AddRange(list);
-		taulukko10.AddRange(list2);
+		taulukko10.AddRange(vakioPisteet);
+		taulukko10.AddRange(lisaPisteet);
 		// The entries are sorted by log and then by position in the log. The separator rows below
 		// depend on this order.
-		IOrderedEnumerable<defAdaptiivnen3> enumerable = from x in taulukko10
+		IOrderedEnumerable<defAdaptiivnen3> jarjestetty = from x in taulukko10
 			orderby x.Polkky, x.mkPolkky
 			select x;
-		taulukko10 = enumerable.ToList();
-		List<int> list4 = new List<int>();
-		List<int> list5 = new List<int>();
-		int num17 = 1;
+		taulukko10 = jarjestetty.ToList();
+		List<int> mkSarake = new List<int>();
+		List<int> lpmSarake = new List<int>();
+		int nykyinenPolkky = 1;
 		// Table layout: -1 first, then each log's positions in the log, with a -(log number) row
 		// at every log change and 9999 last. Every separator row has lpm 0. Example for two logs:
 		// -1, 50, 150, -2, 50, 9999.
-		list4.Add(-1);
-		list5.Add(0);
+		mkSarake.Add(-1);
+		lpmSarake.Add(0);
 		int num18 = checked(taulukko10.Count - 1);
 		for (int i = 0; i <= num18; i = checked(i + 1))
 		{
-			if (enumerable.ElementAtOrDefault(i).Polkky == num17)
+			if (jarjestetty.ElementAtOrDefault(i).Polkky == nykyinenPolkky)
 			{
-				list4.Add(enumerable.ElementAtOrDefault(i).mkPolkky);
-				list5.Add(enumerable.ElementAtOrDefault(i).lpm);
+				mkSarake.Add(jarjestetty.ElementAtOrDefault(i).mkPolkky);
+				lpmSarake.Add(jarjestetty.ElementAtOrDefault(i).lpm);
 				continue;
 			}
-			list4.Add(checked(enumerable.ElementAtOrDefault(i).Polkky * -1));
-			list5.Add(0);
-			num17 = enumerable.ElementAtOrDefault(i).Polkky;
-			list4.Add(enumerable.ElementAtOrDefault(i).mkPolkky);
-			list5.Add(enumerable.ElementAtOrDefault(i).lpm);
+			mkSarake.Add(checked(jarjestetty.ElementAtOrDefault(i).Polkky * -1));
+			lpmSarake.Add(0);
+			nykyinenPolkky = jarjestetty.ElementAtOrDefault(i).Polkky;
+			mkSarake.Add(jarjestetty.ElementAtOrDefault(i).mkPolkky);
+			lpmSarake.Add(jarjestetty.ElementAtOrDefault(i).lpm);
 		}
-		list4.Add(9999);
-		list5.Add(0);
+		mkSarake.Add(9999);
+		lpmSarake.Add(0);
 		diametertable.Clear();
-		int num19 = checked(list4.Count - 1);
+		int num19 = checked(mkSarake.Count - 1);
 		for (int i = 0; i <= num19; i = checked(i + 1))
 		{
-			defMittakohdat item4 = new defMittakohdat
+			defMittakohdat rivi = new defMittakohdat
 			{
-				mk = list4[i],
-				lpm = list5[i]
+				mk = mkSarake[i],
+				lpm = lpmSarake[i]
 			};
-			diametertable.Add(item4);
+			diametertable.Add(rivi);
 		}
 	}
 
@@ -624,38 +617,38 @@ public class lantevanLib_Adaptive
 	/// </summary>
 	protected void adaptiivinen_Rule_3(List<defHCL3_runko> rungot, int runkoInd, ref List<defMittakohdat> taulukko1, ref List<defMittakohdat> taulukko2, ref List<defMittakohdat> taulukko3, XDocument doc, string stemNumber)
 	{
-		List<defMittakohdat> list = new List<defMittakohdat>();
-		lueRawData(ref list, doc, stemNumber, 0, 9999, 10);
-		defMittakohdat item = default(defMittakohdat);
+		List<defMittakohdat> raakaData = new List<defMittakohdat>();
+		lueRawData(ref raakaData, doc, stemNumber, 0, 9999, 10);
+		defMittakohdat valinta = default(defMittakohdat);
 		int num = checked(taulukko2.Count - 1);
 		for (int i = 0; i <= num; i = checked(i + 1))
 		{
 			int mk = taulukko2[i].mk;
-			item.mk = 0;
-			item.lpm = 0;
-			int num2 = 0;
-			int num3 = 0;
-			int num4 = 0;
+			valinta.mk = 0;
+			valinta.lpm = 0;
+			int edellinenMk = 0;
+			int edellinenValinta = 0;
+			int toissaValinta = 0;
 			if (i > 0)
 			{
-				num2 = taulukko2[checked(i - 1)].mk;
+				edellinenMk = taulukko2[checked(i - 1)].mk;
 				// Looks at the picks for the previous two slots. A point is chosen only if both
 				// are empty, so no two chosen points are in adjacent slots.
-				num3 = taulukko3[checked(i - 1)].lpm;
+				edellinenValinta = taulukko3[checked(i - 1)].lpm;
 			}
 			if (i > 1)
 			{
-				num4 = taulukko3[checked(i - 2)].lpm;
+				toissaValinta = taulukko3[checked(i - 2)].lpm;
 			}
 			// The previous position must be exactly 10 cm lower, meaning two consecutive falls in
 			// diameter.
-			if (checked(mk - num2 == 10 & num3 + num4 == 0))
+			if (checked(mk - edellinenMk == 10 & edellinenValinta + toissaValinta == 0))
 			{
-				bool flag = false;
-				item.mk = mk;
-				item.lpm = rungot[runkoInd].wMotoTaulukkoLpm[i];
-				item.rule = rules.Rules_3;
-				item.filter = filters.none;
+				bool siirretty = false;
+				valinta.mk = mk;
+				valinta.lpm = rungot[runkoInd].wMotoTaulukkoLpm[i];
+				valinta.rule = rules.Rules_3;
+				valinta.filter = filters.none;
 				if (i < checked(taulukko2.Count - 2))
 				{
 					mk = checked(mk + 10);
@@ -665,54 +658,54 @@ public class lantevanLib_Adaptive
 						if (suodatetut10cmLapimitat[j].mk == mk)
 						{
 							int lpm = suodatetut10cmLapimitat[j].lpm;
-							int num6 = 0;
-							int num7 = checked(list.Count - 1);
+							int raakaLpm = 0;
+							int num7 = checked(raakaData.Count - 1);
 							for (int k = 0; k <= num7; k = checked(k + 1))
 							{
-								if (list[k].mk == mk)
+								if (raakaData[k].mk == mk)
 								{
-									num6 = list[k].lpm;
+									raakaLpm = raakaData[k].lpm;
 									break;
 								}
 							}
-							// A raw value that differs, or is missing (num6 stays 0), keeps the
+							// A raw value that differs, or is missing (raakaLpm stays 0), keeps the
 							// point at its original position.
-							if (lpm != num6)
+							if (lpm != raakaLpm)
 							{
 								break;
 							}
-							item.mk = mk;
-							item.lpm = rungot[runkoInd].wMotoTaulukkoLpm[checked(i + 1)];
-							item.rule = rules.Rules_3;
-							item.filter = filters.none;
-							flag = true;
+							valinta.mk = mk;
+							valinta.lpm = rungot[runkoInd].wMotoTaulukkoLpm[checked(i + 1)];
+							valinta.rule = rules.Rules_3;
+							valinta.filter = filters.none;
+							siirretty = true;
 							break;
 						}
 					}
-					if (!flag)
+					if (!siirretty)
 					{
-						int num8 = 0;
-						int lpm2 = suodatetut10cmLapimitat[i].lpm;
+						int omaRaakaLpm = 0;
+						int omaLpm = suodatetut10cmLapimitat[i].lpm;
 						mk = taulukko2[i].mk;
-						int num9 = checked(list.Count - 1);
+						int num9 = checked(raakaData.Count - 1);
 						for (int l = 0; l <= num9; l = checked(l + 1))
 						{
-							if (list[l].mk == mk)
+							if (raakaData[l].mk == mk)
 							{
-								num8 = list[l].lpm;
+								omaRaakaLpm = raakaData[l].lpm;
 								break;
 							}
 						}
 						// The point stays, but it is flagged with Filter_3 because the filtered
 						// value differs from the raw one there.
-						if (num8 != lpm2)
+						if (omaRaakaLpm != omaLpm)
 						{
-							item.filter = filters.Filter_3;
+							valinta.filter = filters.Filter_3;
 						}
 					}
 				}
 			}
-			taulukko3.Add(item);
+			taulukko3.Add(valinta);
 		}
 		// Slots left empty have mk 0 and are removed. With the rule disabled the result is still
 		// computed and then emptied.
@@ -754,51 +747,51 @@ public class lantevanLib_Adaptive
 				mk = 0;
 				lpm = rungot[runkoInd].wMotoTaulukkoLpm[i];
 			}
-			defMittakohdat item = default(defMittakohdat);
-			item.mk = mk;
-			item.lpm = lpm;
-			taulukko1.Add(item);
-			defMittakohdat item2 = default(defMittakohdat);
+			defMittakohdat lasku = default(defMittakohdat);
+			lasku.mk = mk;
+			lasku.lpm = lpm;
+			taulukko1.Add(lasku);
+			defMittakohdat laskeva = default(defMittakohdat);
 			if (lpm > 0)
 			{
-				item2.mk = mk;
+				laskeva.mk = mk;
 			}
 			else
 			{
-				item2.mk = 0;
+				laskeva.mk = 0;
 			}
-			item2.lpm = lpm;
-			taulukko2.Add(item2);
+			laskeva.lpm = lpm;
+			taulukko2.Add(laskeva);
 		}
 		int num2 = checked(taulukko2.Count - 1);
 		for (int i = 0; i <= num2; i = checked(i + 1))
 		{
-			int mk2 = taulukko2[i].mk;
-			defMittakohdat item3 = default(defMittakohdat);
-			item3.mk = 0;
-			item3.lpm = 0;
-			int num3 = 0;
-			int num4 = 0;
-			int num5 = 0;
+			int laskevaMk = taulukko2[i].mk;
+			defMittakohdat valinta = default(defMittakohdat);
+			valinta.mk = 0;
+			valinta.lpm = 0;
+			int edellinenMk = 0;
+			int edellinenValinta = 0;
+			int toissaValinta = 0;
 			if (i > 0)
 			{
-				num3 = taulukko2[checked(i - 1)].mk;
-				num4 = taulukko3[checked(i - 1)].lpm;
+				edellinenMk = taulukko2[checked(i - 1)].mk;
+				edellinenValinta = taulukko3[checked(i - 1)].lpm;
 			}
 			if (i > 1)
 			{
-				num5 = taulukko3[checked(i - 2)].lpm;
+				toissaValinta = taulukko3[checked(i - 2)].lpm;
 			}
 			// A point is picked when the previous point also fell and is exactly 10 cm lower, and
 			// neither of the two previous slots was picked.
-			if (checked(mk2 - num3 == 10 & num4 + num5 == 0))
+			if (checked(laskevaMk - edellinenMk == 10 & edellinenValinta + toissaValinta == 0))
 			{
-				item3.mk = mk2;
-				item3.lpm = rungot[runkoInd].wMotoTaulukkoLpm[i];
-				item3.rule = rules.Rules_1;
-				item3.filter = filters.none;
+				valinta.mk = laskevaMk;
+				valinta.lpm = rungot[runkoInd].wMotoTaulukkoLpm[i];
+				valinta.rule = rules.Rules_1;
+				valinta.filter = filters.none;
 			}
-			taulukko3.Add(item3);
+			taulukko3.Add(valinta);
 		}
 		taulukko3.RemoveAll(delegate(defMittakohdat o)
 		{
@@ -819,81 +812,81 @@ public class lantevanLib_Adaptive
 	/// </summary>
 	protected void adaptiivinen_Rule_2(ref List<defMittakohdat> taulukko, XDocument doc, string stemNumber)
 	{
-		int num = 0;
-		int num2 = 0;
-		int num3 = 0;
-		int num4 = 0;
-		int num5 = 0;
-		bool flag = false;
+		int mk = 0;
+		int lpm = 0;
+		int tila = 0;
+		int erotus = 0;
+		int lask = 0;
+		bool valittu = false;
 		int adaptiveStartLength = gAdaptiveSettings.adaptiveStartLength;
 		int rule_2_range = gAdaptiveSettings.rule_2_range;
-		int num6 = 0;
-		List<defMittakohdat> list = new List<defMittakohdat>();
-		lueRawData(ref list, doc, stemNumber, 0, 9999, 10);
+		int lpmS = 0;
+		List<defMittakohdat> raakaData = new List<defMittakohdat>();
+		lueRawData(ref raakaData, doc, stemNumber, 0, 9999, 10);
 		logAdaptive($"[DEBUG]{"i",-4},{"mk",-4},{"lpm",-4},{"lpmS",-4},{"erotus",-6},{"lask",-4},{"rule",-4},{"valittu",-5}", timeStamp: true);
-		int num7 = checked(list.Count - 1);
+		int num7 = checked(raakaData.Count - 1);
 		for (int i = 1; i <= num7; i = checked(i + 1))
 		{
-			flag = false;
-			num6 = 0;
-			num = list[i].mk;
-			if (num >= adaptiveStartLength)
+			valittu = false;
+			lpmS = 0;
+			mk = raakaData[i].mk;
+			if (mk >= adaptiveStartLength)
 			{
 				int num8 = checked(suodatetut10cmLapimitat.Count - 1);
 				for (int j = 0; j <= num8; j = checked(j + 1))
 				{
-					if (suodatetut10cmLapimitat[j].mk == num)
+					if (suodatetut10cmLapimitat[j].mk == mk)
 					{
-						num6 = suodatetut10cmLapimitat[j].lpm;
+						lpmS = suodatetut10cmLapimitat[j].lpm;
 						break;
 					}
 				}
 				// Positions without a filtered value, or with a value of 0, reset the run and are
 				// never picked.
-				if (num6 > 0)
+				if (lpmS > 0)
 				{
-					num2 = list[i].lpm;
-					num4 = checked(num2 - num6);
-					if (num4 > gAdaptiveSettings.rule_2_MinDiamDifference)
+					lpm = raakaData[i].lpm;
+					erotus = checked(lpm - lpmS);
+					if (erotus > gAdaptiveSettings.rule_2_MinDiamDifference)
 					{
-						num3 = 1;
-						num5 = 0;
+						tila = 1;
+						lask = 0;
 					}
-					if (num4 <= gAdaptiveSettings.rule_2_MinDiamDifference)
+					if (erotus <= gAdaptiveSettings.rule_2_MinDiamDifference)
 					{
-						num3 = 2;
-						num5 = checked(num5 + 10);
+						tila = 2;
+						lask = checked(lask + 10);
 					}
-					if (num5 >= rule_2_range & num5 <= checked(rule_2_range + gAdaptiveSettings.rule_2_continueRange))
+					if (lask >= rule_2_range & lask <= checked(rule_2_range + gAdaptiveSettings.rule_2_continueRange))
 					{
-						num3 = 4;
-						flag = true;
+						tila = 4;
+						valittu = true;
 					}
 				}
 				else
 				{
-					num2 = 0;
-					num4 = 0;
-					num5 = 0;
-					num3 = 0;
+					lpm = 0;
+					erotus = 0;
+					lask = 0;
+					tila = 0;
 				}
 			}
-			if (flag)
+			if (valittu)
 			{
-				defMittakohdat item = default(defMittakohdat);
-				item.mk = num;
+				defMittakohdat valinta = default(defMittakohdat);
+				valinta.mk = mk;
 				// The chosen point takes the filtered diameter, not the raw one.
-				item.lpm = num6;
-				item.rule = rules.Rules_2;
-				item.filter = filters.none;
-				taulukko.Add(item);
+				valinta.lpm = lpmS;
+				valinta.rule = rules.Rules_2;
+				valinta.filter = filters.none;
+				taulukko.Add(valinta);
 			}
-			logAdaptive($"[DEBUG]{i,-4},{num,-4},{num2,-4},{num6,-4},{num4,-6},{num5,-4},{num3,-4},{flag,-5}", timeStamp: true);
+			logAdaptive($"[DEBUG]{i,-4},{mk,-4},{lpm,-4},{lpmS,-4},{erotus,-6},{lask,-4},{tila,-4},{valittu,-5}", timeStamp: true);
 			// The run starts over after the window, so a longer agreeing stretch produces repeated
 			// picks.
-			if (num5 >= checked(rule_2_range + gAdaptiveSettings.rule_2_continueRange))
+			if (lask >= checked(rule_2_range + gAdaptiveSettings.rule_2_continueRange))
 			{
-				num5 = 0;
+				lask = 0;
 			}
 		}
 	}
@@ -906,8 +899,8 @@ public class lantevanLib_Adaptive
 	/// </summary>
 	protected internal double adaptiivinen_Slope(List<defMittakohdat> rawSlope, int alku, int loppu, ref double vakio)
 	{
-		List<int> list = new List<int>();
-		List<int> list2 = new List<int>();
+		List<int> xArvot = new List<int>();
+		List<int> yArvot = new List<int>();
 		if (loppu >= rawSlope.Count)
 		{
 			loppu = checked(rawSlope.Count - 1);
@@ -916,57 +909,56 @@ public class lantevanLib_Adaptive
 		{
 			if (i >= 0)
 			{
-				list.Add(rawSlope[i].mk);
-				list2.Add(rawSlope[i].lpm);
+				xArvot.Add(rawSlope[i].mk);
+				yArvot.Add(rawSlope[i].lpm);
 			}
 		}
-		int count = list.Count;
-		double num5 = list.Sum();
-		double num6 = list2.Sum();
-		double num7 = 0.0;
-		double num8 = 0.0;
+		int count = xArvot.Count;
+		double xSumma = xArvot.Sum();
+		double ySumma = yArvot.Sum();
+		double xySumma = 0.0;
+		double x2Summa = 0.0;
 		int num9 = checked(count - 1);
 		for (int i = 0; i <= num9; i = checked(i + 1))
 		{
-			num7 = checked((double)(list[i] * list2[i]) + num7);
+			xySumma = checked((double)(xArvot[i] * yArvot[i]) + xySumma);
 		}
 		int num10 = checked(count - 1);
 		for (int i = 0; i <= num10; i = checked(i + 1))
 		{
-			num8 += Math.Pow(list[i], 2.0);
+			x2Summa += Math.Pow(xArvot[i], 2.0);
 		}
-		double num11 = ((double)count * num7 - num5 * num6) / ((double)count * num8 - Math.Pow(num5, 2.0));
-		double num12 = (num6 - num11 * num5) / (double)count;
-		vakio = num12;
-		return num11;
+		double kulmakerroin = (count * xySumma - xSumma * ySumma) / (count * x2Summa - Math.Pow(xSumma, 2.0));
+		vakio = (ySumma - kulmakerroin * xSumma) / count;
+		return kulmakerroin;
 	}
 
 	/// <summary>
 	/// Only logs a moving slope over ±slopeRange raw points for each position past
-	/// adaptiveStartLength. No table is changed. num is the raw step, used only for the logged
+	/// adaptiveStartLength. No table is changed. askel is the raw step, used only for the logged
 	/// window range.
 	/// </summary>
 	private void adaptiivinen_slopeLiukuva(XDocument doc, string StemNumber)
 	{
-		int num = 0;
-		List<defMittakohdat> list = new List<defMittakohdat>();
-		lueRawData(ref list, doc, StemNumber, 0, 9999, gAdaptiveSettings.rawDataStep);
+		int askel = 0;
+		List<defMittakohdat> raakaData = new List<defMittakohdat>();
+		lueRawData(ref raakaData, doc, StemNumber, 0, 9999, gAdaptiveSettings.rawDataStep);
 		logAdaptive($"[DEBUG] *************** SLOPE ***************");
 		logAdaptive($"[DEBUG] {"mk",4},  {"slope",-10}");
-		if (list.Count > 1)
+		if (raakaData.Count > 1)
 		{
-			num = checked(list[1].mk - list[0].mk);
+			askel = checked(raakaData[1].mk - raakaData[0].mk);
 		}
-		int num2 = checked(list.Count - 1);
+		int num2 = checked(raakaData.Count - 1);
 		for (int i = 0; i <= num2; i = checked(i + 1))
 		{
-			int mk = list[i].mk;
+			int mk = raakaData[i].mk;
 			if (mk > gAdaptiveSettings.adaptiveStartLength)
 			{
 				double vakio = 0.0;
 				// The returned slope is stored in vakio, so the slope is what gets logged.
-				vakio = adaptiivinen_Slope(list, checked(i - gAdaptiveSettings.slopeRange), checked(i + gAdaptiveSettings.slopeRange), ref vakio);
-				logAdaptive(string.Format("[DEBUG] {0,4},  {1:0.000},{2,10}-{3,4}", mk, vakio, checked(mk - gAdaptiveSettings.slopeRange * num), checked(mk + gAdaptiveSettings.slopeRange * num)));
+				vakio = adaptiivinen_Slope(raakaData, checked(i - gAdaptiveSettings.slopeRange), checked(i + gAdaptiveSettings.slopeRange), ref vakio);
+				logAdaptive(string.Format("[DEBUG] {0,4},  {1:0.000},{2,10}-{3,4}", mk, vakio, checked(mk - gAdaptiveSettings.slopeRange * askel), checked(mk + gAdaptiveSettings.slopeRange * askel)));
 			}
 		}
 	}
@@ -980,14 +972,14 @@ public class lantevanLib_Adaptive
 	private void makeExcel(string polku, FileInfo f, List<int> pituusT, int rr)
 	{
 		Application application = new Application();
-		string text = Conversions.ToString(polku + "\\" + Path.GetFileNameWithoutExtension(f.Name) + ".xlsx");
+		string xlsxTiedosto = polku + "\\" + Path.GetFileNameWithoutExtension(f.Name) + ".xlsx";
 		application.ScreenUpdating = false;
-		if (File.Exists(text))
+		if (File.Exists(xlsxTiedosto))
 		{
-			File.Delete(text);
+			File.Delete(xlsxTiedosto);
 		}
-		File.Copy(Conversions.ToString(polku + "\\HQCpohja.xlsx"), text);
-		Microsoft.Office.Interop.Excel.Workbook workbook = application.Workbooks.Open(text, Missing.Value, Missing.Value, Missing.Value, Missing.Value, Missing.Value, Missing.Value, Missing.Value, Missing.Value, Missing.Value, Missing.Value, Missing.Value, Missing.Value, Missing.Value, Missing.Value);
+		File.Copy(polku + "\\HQCpohja.xlsx", xlsxTiedosto);
+		Microsoft.Office.Interop.Excel.Workbook workbook = application.Workbooks.Open(xlsxTiedosto, Missing.Value, Missing.Value, Missing.Value, Missing.Value, Missing.Value, Missing.Value, Missing.Value, Missing.Value, Missing.Value, Missing.Value, Missing.Value, Missing.Value, Missing.Value, Missing.Value);
 		try
 		{
 			Microsoft.Office.Interop.Excel.Worksheet worksheet = (Microsoft.Office.Interop.Excel.Worksheet)workbook.Worksheets[checked(rr + 1)];
@@ -997,22 +989,22 @@ public class lantevanLib_Adaptive
 			{
 				for (int i = 0; i <= num; i++)
 				{
-					string[] array = data[i].Split(',');
-					int num2 = checked(array.Count() - 1);
+					string[] kentat = data[i].Split(',');
+					int num2 = checked(kentat.Count() - 1);
 					for (int j = 0; j <= num2; j++)
 					{
-						worksheet.Cells[i + 3, j + 1] = array[j];
+						worksheet.Cells[i + 3, j + 1] = kentat[j];
 					}
 				}
 				worksheet.get_Range("S50:AK150", Missing.Value).Clear();
 				int num3 = checked(taulukko10.Count - 1);
 				for (int k = 0; k <= num3; k++)
 				{
-					string[] array2 = (Conversions.ToString(taulukko10[k].mkRunko) + "," + Conversions.ToString(taulukko10[k].mkPolkky) + "," + Conversions.ToString(taulukko10[k].Polkky) + "," + Conversions.ToString(taulukko10[k].lpm)).Split(',');
-					int num4 = checked(array2.Count() - 1);
+					string[] taulukko10Kentat = (Conversions.ToString(taulukko10[k].mkRunko) + "," + Conversions.ToString(taulukko10[k].mkPolkky) + "," + Conversions.ToString(taulukko10[k].Polkky) + "," + Conversions.ToString(taulukko10[k].lpm)).Split(',');
+					int num4 = checked(taulukko10Kentat.Count() - 1);
 					for (int l = 0; l <= num4; l++)
 					{
-						worksheet.Cells[k + 50, l + 19] = array2[l];
+						worksheet.Cells[k + 50, l + 19] = taulukko10Kentat[l];
 					}
 				}
 				int num5 = checked(pituusT.Count - 1);
@@ -1040,18 +1032,18 @@ public class lantevanLib_Adaptive
 					int num6 = checked(taulukko9.Count - 1);
 					for (int n = 0; n <= num6; n++)
 					{
-						bool flag = false;
+						bool vakioPiste = false;
 						int num7 = checked(taulukko6.Count - 1);
-						for (int num8 = 0; num8 <= num7; num8++)
+						for (int o = 0; o <= num7; o++)
 						{
-							if (taulukko9[n].mk == taulukko6[num8].mk)
+							if (taulukko9[n].mk == taulukko6[o].mk)
 							{
-								flag = true;
+								vakioPiste = true;
 								break;
 							}
 						}
 						worksheet.Cells[50 + n + 1, 28] = taulukko9[n].mk;
-						if (flag)
+						if (vakioPiste)
 						{
 							worksheet.Cells[50 + n + 1, 29] = taulukko7[n].lpm;
 							worksheet.Cells[50 + n + 1, 30] = taulukko9[n].lpm;
@@ -1070,8 +1062,7 @@ public class lantevanLib_Adaptive
 			// An error is only shown in a message box. The workbook is still saved and closed
 			// below.
 			ProjectData.SetProjectError(ex);
-			Exception ex2 = ex;
-			Interaction.MsgBox(ex2.Message);
+			Interaction.MsgBox(ex.Message);
 			ProjectData.ClearProjectError();
 		}
 		workbook.Save();
@@ -1082,7 +1073,7 @@ public class lantevanLib_Adaptive
 		{
 			ProcessStartInfo startInfo = new ProcessStartInfo
 			{
-				FileName = "\"" + text + "\""
+				FileName = "\"" + xlsxTiedosto + "\""
 			};
 			Process.Start(startInfo);
 		}
@@ -1205,24 +1196,23 @@ public class lantevanLib_Adaptive
 
 	protected internal void removeFilter3()
 	{
-		List<int> list = new List<int>();
-		list.Clear();
+		List<int> filter3Indeksit = new List<int>();
+		filter3Indeksit.Clear();
 		int num = checked(taulukko10.Count - 1);
 		for (int i = 0; i <= num; i = checked(i + 1))
 		{
 			if (taulukko10[i].mkRule == rules.Rules_3 & taulukko10[i].mkFilter == filters.Filter_3)
 			{
-				list.Add(i);
+				filter3Indeksit.Add(i);
 			}
 		}
-		int num2 = checked(list.Count - 1);
+		int num2 = checked(filter3Indeksit.Count - 1);
 		for (int i = 0; i <= num2; i = checked(i + 1))
 		{
-			int index = list[i];
-			defAdaptiivnen3 item = default(defAdaptiivnen3);
-			item = taulukko10[index];
-			item.mkFilter = filters.none;
-			taulukko10[index] = item;
+			int index = filter3Indeksit[i];
+			defAdaptiivnen3 mittakohta = taulukko10[index];
+			mittakohta.mkFilter = filters.none;
+			taulukko10[index] = mittakohta;
 		}
 	}
 
@@ -1234,41 +1224,41 @@ public class lantevanLib_Adaptive
 	/// </summary>
 	protected internal void adaptive_filter1()
 	{
-		List<defMittakohdat> list = new List<defMittakohdat>();
-		List<double> list2 = new List<double>();
-		List<double> list3 = new List<double>();
-		List<int> list4 = new List<int>();
+		List<defMittakohdat> pisteet = new List<defMittakohdat>();
+		List<double> kulmakertoimet = new List<double>();
+		List<double> vakiot = new List<double>();
+		List<int> suodatettavat = new List<int>();
 		double s = 0.0;
 		double c = 0.0;
 		// The number of logs is taken from the last entry, so taulukko10 must be sorted by stem
 		// position.
 		int polkky = taulukko10[checked(taulukko10.Count - 1)].Polkky;
-		list2.Clear();
-		list3.Clear();
-		list4.Clear();
+		kulmakertoimet.Clear();
+		vakiot.Clear();
+		suodatettavat.Clear();
 		for (int i = 1; i <= polkky; i = checked(i + 1))
 		{
-			list.Clear();
-			foreach (defAdaptiivnen3 item2 in taulukko10)
+			pisteet.Clear();
+			foreach (defAdaptiivnen3 mittakohta in taulukko10)
 			{
-				if (item2.Polkky == i & item2.mkRule == rules.Rules_1 & gAdaptiveSettings.filter1_rule_1)
+				if (mittakohta.Polkky == i & mittakohta.mkRule == rules.Rules_1 & gAdaptiveSettings.filter1_rule_1)
 				{
-					defMittakohdat item = default(defMittakohdat);
-					item.mk = item2.mkPolkky;
-					item.lpm = item2.lpm;
-					list.Add(item);
+					defMittakohdat piste = default(defMittakohdat);
+					piste.mk = mittakohta.mkPolkky;
+					piste.lpm = mittakohta.lpm;
+					pisteet.Add(piste);
 				}
-				if (item2.Polkky == i & item2.mkRule == rules.Rules_3 & gAdaptiveSettings.filter1_rule_3)
+				if (mittakohta.Polkky == i & mittakohta.mkRule == rules.Rules_3 & gAdaptiveSettings.filter1_rule_3)
 				{
-					defMittakohdat item3 = default(defMittakohdat);
-					item3.mk = item2.mkPolkky;
-					item3.lpm = item2.lpm;
-					list.Add(item3);
+					defMittakohdat piste = default(defMittakohdat);
+					piste.mk = mittakohta.mkPolkky;
+					piste.lpm = mittakohta.lpm;
+					pisteet.Add(piste);
 				}
 			}
-			adaptive_filter1_laske(list, ref s, ref c);
-			list2.Add(s);
-			list3.Add(c);
+			adaptive_filter1_laske(pisteet, ref s, ref c);
+			kulmakertoimet.Add(s);
+			vakiot.Add(c);
 			logAdaptive("[DEBUG]TrendLine, Polkky=" + Conversions.ToString(i) + ", y=" + Conversions.ToString(Math.Round(s, 4)) + "x + " + Conversions.ToString(Math.Round(c, 2)));
 		}
 		int num5 = checked(taulukko10.Count - 1);
@@ -1276,28 +1266,26 @@ public class lantevanLib_Adaptive
 		{
 			if (taulukko10[j].mkRule == rules.Rules_1 | taulukko10[j].mkRule == rules.Rules_2 | taulukko10[j].mkRule == rules.Rules_3)
 			{
-				int num6 = checked(taulukko10[j].Polkky - 1);
-				double num7 = list2[num6] * (double)taulukko10[j].mkPolkky + list3[num6];
-				double num8 = (double)taulukko10[j].lpm * (1.0 - (double)gAdaptiveSettings.filter1_limit / 1000.0);
-				string text = "";
-				text = "polkky=" + Conversions.ToString(checked(num6 + 1)) + ", mk=" + Conversions.ToString(taulukko10[j].mkPolkky) + ", kaava=" + Conversions.ToString(Math.Round(num7, 2)) + ",lpm=" + Conversions.ToString(taulukko10[j].lpm) + ", raja=" + Conversions.ToString(Math.Round(num8, 2));
+				int polkkyInd = checked(taulukko10[j].Polkky - 1);
+				double trendi = kulmakertoimet[polkkyInd] * taulukko10[j].mkPolkky + vakiot[polkkyInd];
+				double raja = taulukko10[j].lpm * (1.0 - gAdaptiveSettings.filter1_limit / 1000.0);
+				string rivi = "polkky=" + Conversions.ToString(checked(polkkyInd + 1)) + ", mk=" + Conversions.ToString(taulukko10[j].mkPolkky) + ", kaava=" + Conversions.ToString(Math.Round(trendi, 2)) + ",lpm=" + Conversions.ToString(taulukko10[j].lpm) + ", raja=" + Conversions.ToString(Math.Round(raja, 2));
 				// A value of 0 or below (no trend line) never flags a point.
-				if (num7 < num8 & num7 > 0.0)
+				if (trendi < raja & trendi > 0.0)
 				{
-					list4.Add(j);
-					text += "=> poisto";
+					suodatettavat.Add(j);
+					rivi += "=> poisto";
 				}
-				logAdaptive("[DEBUG]" + text);
+				logAdaptive("[DEBUG]" + rivi);
 			}
 		}
-		int num9 = checked(list4.Count - 1);
+		int num9 = checked(suodatettavat.Count - 1);
 		for (int j = 0; j <= num9; j = checked(j + 1))
 		{
-			int index = list4[j];
-			defAdaptiivnen3 item4 = default(defAdaptiivnen3);
-			item4 = taulukko10[index];
-			item4.mkFilter = filters.Filter_1;
-			taulukko10[index] = item4;
+			int index = suodatettavat[j];
+			defAdaptiivnen3 suodatettava = taulukko10[index];
+			suodatettava.mkFilter = filters.Filter_1;
+			taulukko10[index] = suodatettava;
 		}
 	}
 
@@ -1309,58 +1297,56 @@ public class lantevanLib_Adaptive
 	/// </summary>
 	protected void muodostaAdaptiivinenMittakohtaTaulukko(ref List<defHCL3_runko> r, List<defHCL3_polkky> p, XDocument doc, FileInfo f, string polku, ref List<defMittakohdat> diametertable, bool simulator)
 	{
-		List<defMittakohdat> list = new List<defMittakohdat>();
-		List<defMittakohdat> list2 = new List<defMittakohdat>();
-		List<defMittakohdat> list3 = new List<defMittakohdat>();
-		List<defMittakohdat> list4 = new List<defMittakohdat>();
-		List<defMittakohdat> list5 = new List<defMittakohdat>();
-		List<defMittakohdat> list6 = new List<defMittakohdat>();
-		List<defMittakohdat> list7 = new List<defMittakohdat>();
-		List<defMittakohdat> list8 = new List<defMittakohdat>();
-		List<defMittakohdat> list9 = new List<defMittakohdat>();
-		List<int> list10 = new List<int>();
-		List<int> list11 = new List<int>();
+		List<defMittakohdat> taulukko1 = new List<defMittakohdat>();
+		List<defMittakohdat> taulukko2 = new List<defMittakohdat>();
+		List<defMittakohdat> rule1Mittakohdat = new List<defMittakohdat>();
+		List<defMittakohdat> rule3Mittakohdat = new List<defMittakohdat>();
+		List<defMittakohdat> taulukko4 = new List<defMittakohdat>();
+		List<defMittakohdat> taulukko5 = new List<defMittakohdat>();
+		List<defMittakohdat> rule2Mittakohdat = new List<defMittakohdat>();
+		List<defMittakohdat> adaptiivisetMittakohdat = new List<defMittakohdat>();
+		List<int> polkynAlut = new List<int>();
+		List<int> polkynTyviLpm = new List<int>();
 		lantevanLib_StringAndNumberHandling stringAndNumberHandling = new lantevanLib_StringAndNumberHandling();
 		runkojenMittakohdat.Clear();
 		int num = checked(r.Count - 1);
 		for (int i = 0; i <= num; i = checked(i + 1))
 		{
 			string numero = stringAndNumberHandling.charToStr_V001(r[i].sRunkoNro);
-			list.Clear();
-			list2.Clear();
-			list3.Clear();
-			list4.Clear();
-			list6.Clear();
-			list7.Clear();
+			taulukko1.Clear();
+			taulukko2.Clear();
+			rule1Mittakohdat.Clear();
+			taulukko4.Clear();
+			taulukko5.Clear();
 			taulukko6.Clear();
 			taulukko7.Clear();
 			taulukko8.Clear();
 			taulukko9.Clear();
 			taulukko10.Clear();
-			list10.Clear();
-			list11.Clear();
+			polkynAlut.Clear();
+			polkynTyviLpm.Clear();
 			data.Clear();
-			list8.Clear();
-			list5.Clear();
-			list9.Clear();
+			rule2Mittakohdat.Clear();
+			rule3Mittakohdat.Clear();
+			adaptiivisetMittakohdat.Clear();
 			logAdaptive("[DEBUG]StemNumber: " + numero);
 			muodostaM_taulukot(doc, numero);
 			muodosta10SuodatetutTaulukko(r, i);
 			// Rule 3 reads the taulukko2 list filled by Rule 1, so Rule 1 must run first.
-			adaptiivinen_Rule_1(r, i, ref list2, ref list3, ref list4);
-			adaptiivinen_Rule_3(r, i, ref list2, ref list3, ref list5, doc, numero);
+			adaptiivinen_Rule_1(r, i, ref taulukko1, ref taulukko2, ref rule1Mittakohdat);
+			adaptiivinen_Rule_3(r, i, ref taulukko1, ref taulukko2, ref rule3Mittakohdat, doc, numero);
 			if (gAdaptiveSettings.rule_2_enabled)
 			{
-				adaptiivinen_Rule_2(ref list8, doc, numero);
+				adaptiivinen_Rule_2(ref rule2Mittakohdat, doc, numero);
 			}
 			if (gAdaptiveSettings.slopeRange > 0)
 			{
 				adaptiivinen_slopeLiukuva(doc, numero);
 			}
-			debug_defMittakohdat("TAULUKKO1", list2);
-			debug_defMittakohdat("TAULUKKO2", list3);
-			debug_defMittakohdat("RULE#1 mittakohdat", list4);
-			debug_defMittakohdat("RULE#3 mittakohdat", list5);
+			debug_defMittakohdat("TAULUKKO1", taulukko1);
+			debug_defMittakohdat("TAULUKKO2", taulukko2);
+			debug_defMittakohdat("RULE#1 mittakohdat", rule1Mittakohdat);
+			debug_defMittakohdat("RULE#3 mittakohdat", rule3Mittakohdat);
 			// The stem's own 10 cm table is used here only for reading standard point diameters.
 			// It is replaced at the end.
 			diametertable.Clear();
@@ -1372,56 +1358,56 @@ public class lantevanLib_Adaptive
 				item.mk = r[i].wMotoTaulukkoMk[j];
 				diametertable.Add(item);
 			}
-			int num3 = 0;
-			int num4 = 1;
-			int num5 = -1;
-			string text = "";
-			// list10 collects the stem positions where logs start: 0, then each cumulative end,
+			int edellistenPituus = 0;
+			int polkky = 1;
+			int edellinenRunko = -1;
+			string polkkyLista = "";
+			// polkynAlut collects the stem positions where logs start: 0, then each cumulative end,
 			// closed with 9999. Example: logs of 430 and 500 give 0, 430, 930, 9999.
-			list10.Add(0);
+			polkynAlut.Add(0);
 			int num6 = checked(p.Count - 1);
 			for (int j = 0; j <= num6; j = checked(j + 1))
 			{
 				if (r[i].RunkoInd == p[j].RunkoInd)
 				{
 					int pituus_cm = p[j].wMotoPituus_cm;
-					int num7 = 0;
-					int num8 = adaptive_getMkKpl(pituus_cm);
-					int num9 = 0;
-					num5 = p[j].RunkoInd;
-					text = string.Concat(text, "Pölkky, ", stringAndNumberHandling.charToStr_V001(p[j].sPtl), ", ", Conversions.ToString(pituus_cm), "\r\n");
-					for (int k = 0; k <= num8; k = checked(k + 1))
+					int mkPolkky = 0;
+					int mkKpl = adaptive_getMkKpl(pituus_cm);
+					int lapimitta = 0;
+					edellinenRunko = p[j].RunkoInd;
+					polkkyLista = string.Concat(polkkyLista, "Pölkky, ", stringAndNumberHandling.charToStr_V001(p[j].sPtl), ", ", Conversions.ToString(pituus_cm), "\r\n");
+					for (int k = 0; k <= mkKpl; k = checked(k + 1))
 					{
-						if (k < num8)
+						if (k < mkKpl)
 						{
-							num7 = adaptive_laskeMittausKohta(k, 100, p[j].iTyvi, "0", num4);
-							num9 = adaptive_getDiameter(checked(num7 + num3), diametertable);
+							mkPolkky = adaptive_laskeMittausKohta(k, 100, p[j].iTyvi, "0", polkky);
+							lapimitta = adaptive_getDiameter(checked(mkPolkky + edellistenPituus), diametertable);
 						}
 						else
 						{
-							num7 = adaptive_getViimMK(pituus_cm);
-							num9 = adaptive_getDiameter(checked(num7 + num3), diametertable);
+							mkPolkky = adaptive_getViimMK(pituus_cm);
+							lapimitta = adaptive_getDiameter(checked(mkPolkky + edellistenPituus), diametertable);
 						}
 						defMittakohdat item2 = default(defMittakohdat);
-						item2.mk = num7;
-						item2.lpm = num9;
-						list6.Add(item2);
+						item2.mk = mkPolkky;
+						item2.lpm = lapimitta;
+						taulukko4.Add(item2);
 						defMittakohdat item3 = default(defMittakohdat);
-						item3.mk = checked(num7 + num3);
-						item3.lpm = num9;
-						list7.Add(item3);
+						item3.mk = checked(mkPolkky + edellistenPituus);
+						item3.lpm = lapimitta;
+						taulukko5.Add(item3);
 						defMittakohdat item4 = default(defMittakohdat);
-						item4.mk = checked(num7 + num3);
-						item4.lpm = num4;
+						item4.mk = checked(mkPolkky + edellistenPituus);
+						item4.lpm = polkky;
 						taulukko6.Add(item4);
 						if (k == 0)
 						{
-							list11.Add(num9);
+							polkynTyviLpm.Add(lapimitta);
 						}
 						defAdaptiivnen3 item5 = default(defAdaptiivnen3);
 						item5.mkRunko = item3.mk;
 						item5.mkPolkky = item2.mk;
-						item5.Polkky = num4;
+						item5.Polkky = polkky;
 						item5.lpm = item2.lpm;
 						item5.mkTyyppi = eMkTyypit.Standard;
 						item5.mkRule = rules.standard;
@@ -1430,7 +1416,7 @@ public class lantevanLib_Adaptive
 					int num14 = checked(M1A.Count - 1);
 					for (int l = 0; l <= num14; l = checked(l + 1))
 					{
-						if (M1A[l].rInd != p[j].RunkoInd || M1A[l].pInd != num4)
+						if (M1A[l].rInd != p[j].RunkoInd || M1A[l].pInd != polkky)
 						{
 							continue;
 						}
@@ -1438,7 +1424,7 @@ public class lantevanLib_Adaptive
 						{
 							int mkInd = M1A[l].mkInd;
 							defMittakohdat item6 = default(defMittakohdat);
-							item6.mk = checked(M1A[l].Mk + num3);
+							item6.mk = checked(M1A[l].Mk + edellistenPituus);
 							item6.lpm = M1A[l].Lpm;
 							taulukko7.Add(item6);
 							if (M2A.Count > 0)
@@ -1449,7 +1435,7 @@ public class lantevanLib_Adaptive
 								if (mkInd == M2A[l].mkInd)
 								{
 									defMittakohdat item7 = default(defMittakohdat);
-									item7.mk = checked(M2A[l].Mk + num3);
+									item7.mk = checked(M2A[l].Mk + edellistenPituus);
 									item7.lpm = M2A[l].Lpm;
 									taulukko8.Add(item7);
 								}
@@ -1468,7 +1454,7 @@ public class lantevanLib_Adaptive
 							if (mkInd == M3A[l].mkInd)
 							{
 								defMittakohdat item9 = default(defMittakohdat);
-								item9.mk = checked(M3A[l].Mk + num3);
+								item9.mk = checked(M3A[l].Mk + edellistenPituus);
 								item9.lpm = M3A[l].Lpm;
 								taulukko9.Add(item9);
 							}
@@ -1486,46 +1472,46 @@ public class lantevanLib_Adaptive
 							ProjectData.ClearProjectError();
 						}
 					}
-					num3 = checked(num3 + pituus_cm);
-					list10.Add(num3);
+					edellistenPituus = checked(edellistenPituus + pituus_cm);
+					polkynAlut.Add(edellistenPituus);
 				}
-				if (num5 == p[j].RunkoInd)
+				if (edellinenRunko == p[j].RunkoInd)
 				{
-					num4 = checked(num4 + 1);
+					polkky = checked(polkky + 1);
 				}
-				if (num5 != p[j].RunkoInd)
+				if (edellinenRunko != p[j].RunkoInd)
 				{
-					num4 = 1;
+					polkky = 1;
 				}
 			}
-			list10.Add(9999);
-			debug_defMittakohdat("TAULUKKO4", list6);
-			debug_defMittakohdat("TAULUKKO5", list7);
+			polkynAlut.Add(9999);
+			debug_defMittakohdat("TAULUKKO4", taulukko4);
+			debug_defMittakohdat("TAULUKKO5", taulukko5);
 			debug_defMittakohdat("TAULUKKO6", taulukko6);
 			debug_defMittakohdat("TAULUKKO10", taulukko10);
 			debug_defMittakohdat("TAULUKKO7 M1 ", taulukko7);
 			debug_defMittakohdat("TAULUKKO8 M2", taulukko8);
 			debug_defMittakohdat("TAULUKKO9 M3", taulukko9);
-			list9.AddRange(list4);
-			list9.AddRange(list8);
-			list9.AddRange(list5);
-			list9.Sort((defMittakohdat x, defMittakohdat y) => x.mk.CompareTo(y.mk));
+			adaptiivisetMittakohdat.AddRange(rule1Mittakohdat);
+			adaptiivisetMittakohdat.AddRange(rule2Mittakohdat);
+			adaptiivisetMittakohdat.AddRange(rule3Mittakohdat);
+			adaptiivisetMittakohdat.Sort((defMittakohdat x, defMittakohdat y) => x.mk.CompareTo(y.mk));
 			logAdaptive("[DEBUG]********* Adaptiivet mittakohdat ***********");
 			logAdaptive($"[DEBUG]{"mk",-4},{"lpm",-4},{"rule",-4}");
-			int num15 = checked(list9.Count - 1);
+			int num15 = checked(adaptiivisetMittakohdat.Count - 1);
 			for (int j = 0; j <= num15; j = checked(j + 1))
 			{
-				logAdaptive($"[DEBUG]{list9[j].mk,4},{list9[j].lpm,4},{Conversions.ToString(checked((int)list9[j].rule + 1)),4}");
+				logAdaptive($"[DEBUG]{adaptiivisetMittakohdat[j].mk,4},{adaptiivisetMittakohdat[j].lpm,4},{Conversions.ToString(checked((int)adaptiivisetMittakohdat[j].rule + 1)),4}");
 			}
 			// Everything past this index is an extra point added below. The duplicate check only
 			// looks at these, not at the standard points.
-			int num16 = checked(taulukko10.Count - 1);
+			int viimeinenVakio = checked(taulukko10.Count - 1);
 			int adaptiveStartLength = gAdaptiveSettings.adaptiveStartLength;
-			int num17 = checked(list9.Count - 1);
+			int num17 = checked(adaptiivisetMittakohdat.Count - 1);
 			for (int j = 0; j <= num17; j = checked(j + 1))
 			{
-				int mk = list9[j].mk;
-				bool flag = false;
+				int mk = adaptiivisetMittakohdat[j].mk;
+				bool loytyi = false;
 				// Points at or below adaptiveStartLength are never added.
 				if (mk <= adaptiveStartLength)
 				{
@@ -1533,37 +1519,37 @@ public class lantevanLib_Adaptive
 				}
 				if (!gAdaptiveSettings.allowDublicate)
 				{
-					int num18 = checked(num16 + 1);
+					int ensimmainenLisa = checked(viimeinenVakio + 1);
 					int num19 = checked(taulukko10.Count - 1);
-					for (int k = num18; k <= num19; k = checked(k + 1))
+					for (int k = ensimmainenLisa; k <= num19; k = checked(k + 1))
 					{
 						if (taulukko10[k].mkRunko == mk)
 						{
-							flag = true;
+							loytyi = true;
 						}
 					}
 				}
-				if (!flag)
+				if (!loytyi)
 				{
 					defAdaptiivnen3 item11 = default(defAdaptiivnen3);
 					item11.mkRunko = mk;
 					// mkPolkky 0 marks extra points whose position in the log is worked out after
 					// sorting.
 					item11.mkPolkky = 0;
-					int num20 = checked(list10.Count - 1);
+					int num20 = checked(polkynAlut.Count - 1);
 					for (int k = 0; k <= num20; k = checked(k + 1))
 					{
 						// The log is the count of log starts below mk. Using the example starts
 						// above, mk 600 is log 2.
-						if (mk > list10[k])
+						if (mk > polkynAlut[k])
 						{
 							item11.Polkky = checked(k + 1);
 						}
 					}
-					item11.lpm = list9[j].lpm;
-					item11.mkRule = list9[j].rule;
+					item11.lpm = adaptiivisetMittakohdat[j].lpm;
+					item11.mkRule = adaptiivisetMittakohdat[j].rule;
 					item11.mkTyyppi = eMkTyypit.Extra;
-					item11.mkFilter = list9[j].filter;
+					item11.mkFilter = adaptiivisetMittakohdat[j].filter;
 					taulukko10.Add(item11);
 				}
 			}
@@ -1575,7 +1561,7 @@ public class lantevanLib_Adaptive
 				{
 					defAdaptiivnen3 value = taulukko10[j];
 					// Example: mk 600 in log 2 gives 600 - 430 = 170.
-					value.mkPolkky = checked(taulukko10[j].mkRunko - list10[taulukko10[j].Polkky - 1]);
+					value.mkPolkky = checked(taulukko10[j].mkRunko - polkynAlut[taulukko10[j].Polkky - 1]);
 					taulukko10[j] = value;
 				}
 			}
@@ -1586,8 +1572,8 @@ public class lantevanLib_Adaptive
 			// The filters only mark points. Removal happens later.
 			removeFilter3();
 			debug_defMittakohdat("TAULUKKO10-2", taulukko10);
-			List<int> list12 = new List<int>();
-			list12.Clear();
+			List<int> kielletyt = new List<int>();
+			kielletyt.Clear();
 			int num22 = checked(taulukko10.Count - 1);
 			for (int j = 0; j <= num22; j = checked(j + 1))
 			{
@@ -1595,18 +1581,18 @@ public class lantevanLib_Adaptive
 				// log. Indexes are removed from the end so the earlier ones stay valid.
 				if (taulukko10[j].mkTyyppi != eMkTyypit.Standard & taulukko10[j].mkPolkky < gAdaptiveSettings.logForbittenZone)
 				{
-					list12.Add(j);
+					kielletyt.Add(j);
 				}
 			}
 			checked
 			{
-				for (int j = list12.Count - 1; j >= 0; j += -1)
+				for (int j = kielletyt.Count - 1; j >= 0; j += -1)
 				{
-					taulukko10.RemoveAt(list12[j]);
+					taulukko10.RemoveAt(kielletyt[j]);
 				}
 				debug_defMittakohdat("TAULUKKO10-3", taulukko10);
-				List<int> list13 = new List<int>();
-				list13.Clear();
+				List<int> duplikaatit = new List<int>();
+				duplikaatit.Clear();
 				int num23 = checked(taulukko10.Count - 1);
 				// Extra points at the same stem position as a standard point are dropped, and the
 				// standard point stays.
@@ -1621,26 +1607,26 @@ public class lantevanLib_Adaptive
 					{
 						if (taulukko10[l].mkRule != rules.standard && taulukko10[j].mkRunko == taulukko10[l].mkRunko)
 						{
-							bool flag2 = true;
-							if (list13.IndexOf(l) >= 0)
+							bool uusi = true;
+							if (duplikaatit.IndexOf(l) >= 0)
 							{
-								flag2 = false;
+								uusi = false;
 							}
-							if (flag2)
+							if (uusi)
 							{
-								list13.Add(l);
+								duplikaatit.Add(l);
 							}
 						}
 					}
 				}
-				for (int j = list13.Count - 1; j >= 0; j += -1)
+				for (int j = duplikaatit.Count - 1; j >= 0; j += -1)
 				{
-					taulukko10.RemoveAt(list13[j]);
+					taulukko10.RemoveAt(duplikaatit[j]);
 				}
 				debug_defMittakohdat("TAULUKKO10-3.1, duplikaatti extrat poistettu", taulukko10);
-				List<int> list14 = new List<int>();
+				List<int> turvaalueella = new List<int>();
 				int standardPointSafeZone = gAdaptiveSettings.standardPointSafeZone;
-				list14.Clear();
+				turvaalueella.Clear();
 				int num25 = checked(taulukko10.Count - 1);
 				// Extra points directly next to a standard point and within ±standardPointSafeZone
 				// of it are removed. With the default zone of 0 only equal positions are removed.
@@ -1652,33 +1638,33 @@ public class lantevanLib_Adaptive
 					{
 						continue;
 					}
-					int num26 = 0;
-					int num27;
+					int suunta = 0;
+					int naapuri;
 					do
 					{
-						num27 = ((num26 == 0) ? checked(k - 1) : checked(k + 1));
-						if (num27 >= 0 & num27 < taulukko10.Count)
+						naapuri = ((suunta == 0) ? checked(k - 1) : checked(k + 1));
+						if (naapuri >= 0 & naapuri < taulukko10.Count)
 						{
-							Console.Write("\t- mk={1}, j={0}, raja={2}, ", num27, taulukko10[num27].mkRunko, standardPointSafeZone);
-							Console.Write(", tyyppi={0}", taulukko10[num27].mkTyyppi);
-							if (taulukko10[num27].mkTyyppi != eMkTyypit.Standard)
+							Console.Write("\t- mk={1}, j={0}, raja={2}, ", naapuri, taulukko10[naapuri].mkRunko, standardPointSafeZone);
+							Console.Write(", tyyppi={0}", taulukko10[naapuri].mkTyyppi);
+							if (taulukko10[naapuri].mkTyyppi != eMkTyypit.Standard)
 							{
-								Console.Write(", {1}, {0}-{2}", taulukko10[k].mkRunko - standardPointSafeZone, taulukko10[num27].mkRunko, taulukko10[k].mkRunko + standardPointSafeZone);
-								if (taulukko10[k].mkRunko - standardPointSafeZone <= taulukko10[num27].mkRunko & taulukko10[k].mkRunko + standardPointSafeZone >= taulukko10[num27].mkRunko)
+								Console.Write(", {1}, {0}-{2}", taulukko10[k].mkRunko - standardPointSafeZone, taulukko10[naapuri].mkRunko, taulukko10[k].mkRunko + standardPointSafeZone);
+								if (taulukko10[k].mkRunko - standardPointSafeZone <= taulukko10[naapuri].mkRunko & taulukko10[k].mkRunko + standardPointSafeZone >= taulukko10[naapuri].mkRunko)
 								{
-									Console.Write(" => POISTO, runkomk=" + Conversions.ToString(taulukko10[num27].mkRunko));
-									list14.Add(taulukko10[num27].mkRunko);
+									Console.Write(" => POISTO, runkomk=" + Conversions.ToString(taulukko10[naapuri].mkRunko));
+									turvaalueella.Add(taulukko10[naapuri].mkRunko);
 								}
 							}
 						}
 						Console.WriteLine();
-						num26 = checked(num26 + 1);
+						suunta = checked(suunta + 1);
 					}
-					while (num26 <= 1);
+					while (suunta <= 1);
 				}
-				for (int k = list14.Count - 1; k >= 0; k += -1)
+				for (int k = turvaalueella.Count - 1; k >= 0; k += -1)
 				{
-					int poistettava = list14[k];
+					int poistettava = turvaalueella[k];
 					taulukko10.RemoveAll((defAdaptiivnen3 o) => o.mkRunko == poistettava);
 				}
 				debug_defMittakohdat("TAULUKKO10-3.2, vakio mittapisteen turvaalue tehty", taulukko10);
@@ -1687,110 +1673,110 @@ public class lantevanLib_Adaptive
 				// file.
 				if (!simulator | !gAdaptiveSettings.extraAttributes)
 				{
-					List<int> list15 = new List<int>();
-					list15.Clear();
+					List<int> poistettavat = new List<int>();
+					poistettavat.Clear();
 					int num28 = checked(taulukko10.Count - 1);
 					for (int j = 0; j <= num28; j = checked(j + 1))
 					{
 						if (taulukko10[j].mkFilter != filters.none)
 						{
-							list15.Add(j);
+							poistettavat.Add(j);
 						}
 					}
-					for (int j = list15.Count - 1; j >= 0; j += -1)
+					for (int j = poistettavat.Count - 1; j >= 0; j += -1)
 					{
-						taulukko10.RemoveAt(list15[j]);
+						taulukko10.RemoveAt(poistettavat[j]);
 					}
-					list15.Clear();
+					poistettavat.Clear();
 					int num29 = checked(taulukko10.Count - 1);
 					// Keeps the first extra point at each stem position and removes the later
 					// ones.
 					for (int j = 0; j <= num29; j = checked(j + 1))
 					{
-						int num30 = checked(j + 1);
+						int seuraava = checked(j + 1);
 						int num31 = checked(taulukko10.Count - 1);
-						for (int l = num30; l <= num31; l = checked(l + 1))
+						for (int l = seuraava; l <= num31; l = checked(l + 1))
 						{
 							if (taulukko10[j].mkRule != rules.standard && taulukko10[j].mkRunko == taulukko10[l].mkRunko)
 							{
-								bool flag3 = true;
-								if (list15.IndexOf(l) >= 0)
+								bool uusi = true;
+								if (poistettavat.IndexOf(l) >= 0)
 								{
-									flag3 = false;
+									uusi = false;
 								}
-								if (flag3)
+								if (uusi)
 								{
-									list15.Add(l);
+									poistettavat.Add(l);
 								}
 							}
 						}
 					}
-					for (int j = list15.Count - 1; j >= 0; j += -1)
+					for (int j = poistettavat.Count - 1; j >= 0; j += -1)
 					{
-						taulukko10.RemoveAt(list15[j]);
+						taulukko10.RemoveAt(poistettavat[j]);
 					}
 					debug_defMittakohdat("TAULUKKO10-4, saksille siirretaan", taulukko10, polku + "\\kaikki_mittakohdat_runko_" + numero.ToString().PadLeft(2, '0') + ".txt", debug: false);
 				}
 				// The simulator logs a copy without flagged points. taulukko10 itself keeps them.
 				if (simulator)
 				{
-					List<int> list16 = new List<int>();
-					List<defAdaptiivnen3> list17 = new List<defAdaptiivnen3>();
-					list17.Clear();
+					List<int> suodatetut = new List<int>();
+					List<defAdaptiivnen3> simuTaulukko = new List<defAdaptiivnen3>();
+					simuTaulukko.Clear();
 					int num32 = checked(taulukko10.Count - 1);
 					for (int j = 0; j <= num32; j = checked(j + 1))
 					{
 						defAdaptiivnen3 item12 = taulukko10[j];
-						list17.Add(item12);
+						simuTaulukko.Add(item12);
 					}
-					list16.Clear();
-					int num33 = checked(list17.Count - 1);
+					suodatetut.Clear();
+					int num33 = checked(simuTaulukko.Count - 1);
 					for (int j = 0; j <= num33; j = checked(j + 1))
 					{
-						if (list17[j].mkFilter != filters.none)
+						if (simuTaulukko[j].mkFilter != filters.none)
 						{
-							list16.Add(j);
+							suodatetut.Add(j);
 						}
 					}
-					for (int j = list16.Count - 1; j >= 0; j += -1)
+					for (int j = suodatetut.Count - 1; j >= 0; j += -1)
 					{
-						list17.RemoveAt(list16[j]);
+						simuTaulukko.RemoveAt(suodatetut[j]);
 					}
-					debug_defMittakohdat("tmpTaulukko-4 Simu, saksille siirretaan", list17);
+					debug_defMittakohdat("tmpTaulukko-4 Simu, saksille siirretaan", simuTaulukko);
 				}
-				List<int> list18 = new List<int>();
-				List<int> list19 = new List<int>();
-				int num34 = 1;
+				List<int> mkSarake = new List<int>();
+				List<int> lpmSarake = new List<int>();
+				int nykyinenPolkky = 1;
 				// Same layout as the 10 cm mode: -1 first, -(log number) at every log change and
 				// 9999 last, each with lpm 0.
-				list18.Add(-1);
-				list19.Add(0);
+				mkSarake.Add(-1);
+				lpmSarake.Add(0);
 				int num35 = checked(taulukko10.Count - 1);
 				for (int j = 0; j <= num35; j = checked(j + 1))
 				{
-					if (taulukko10[j].Polkky == num34)
+					if (taulukko10[j].Polkky == nykyinenPolkky)
 					{
-						list18.Add(taulukko10[j].mkPolkky);
-						list19.Add(taulukko10[j].lpm);
+						mkSarake.Add(taulukko10[j].mkPolkky);
+						lpmSarake.Add(taulukko10[j].lpm);
 					}
 					else
 					{
-						list18.Add(taulukko10[j].Polkky * -1);
-						list19.Add(0);
-						num34 = taulukko10[j].Polkky;
-						list18.Add(taulukko10[j].mkPolkky);
-						list19.Add(taulukko10[j].lpm);
+						mkSarake.Add(taulukko10[j].Polkky * -1);
+						lpmSarake.Add(0);
+						nykyinenPolkky = taulukko10[j].Polkky;
+						mkSarake.Add(taulukko10[j].mkPolkky);
+						lpmSarake.Add(taulukko10[j].lpm);
 					}
 				}
-				list18.Add(9999);
-				list19.Add(0);
+				mkSarake.Add(9999);
+				lpmSarake.Add(0);
 				diametertable.Clear();
-				int num36 = checked(list18.Count - 1);
+				int num36 = checked(mkSarake.Count - 1);
 				for (int j = 0; j <= num36; j = checked(j + 1))
 				{
 					defMittakohdat item13 = default(defMittakohdat);
-					item13.mk = list18[j];
-					item13.lpm = list19[j];
+					item13.mk = mkSarake[j];
+					item13.lpm = lpmSarake[j];
 					diametertable.Add(item13);
 				}
 			}
@@ -1850,7 +1836,7 @@ public class lantevanLib_Adaptive
 	/// </summary>
 	public void tallennaAdaptiivnenXML(string filename)
 	{
-		gAdaptiveSettings.version = "0.4.0";
+		gAdaptiveSettings.version = VERSIO;
 		FileStream stream = new FileStream(filename, FileMode.Create);
 		new XmlSerializer(typeof(defAdaptiivinenSettings)).Serialize(stream, gAdaptiveSettings);
 		stream.Close();
@@ -1872,9 +1858,8 @@ public class lantevanLib_Adaptive
 		XmlSerializer xmlSerializer = new XmlSerializer(gAdaptiveSettings.GetType());
 		// Closed also when the file can't be read.
 		using FileStream stream = new FileStream(filename, FileMode.Open);
-		lantevanLib_Adaptive lantevanLib_Adaptive = this;
 		object obj = xmlSerializer.Deserialize(stream);
-		lantevanLib_Adaptive.gAdaptiveSettings = ((obj == null) ? default(defAdaptiivinenSettings) : ((defAdaptiivinenSettings)obj));
+		gAdaptiveSettings = ((obj == null) ? default(defAdaptiivinenSettings) : ((defAdaptiivinenSettings)obj));
 		stream.Close();
 	}
 
@@ -1887,50 +1872,41 @@ public class lantevanLib_Adaptive
 	{
 		// A template tree is built once and then cloned. Each clone starts with one placeholder
 		// child, which is removed after real content has been added.
-		XElement xElement = new XElement(XName.Get("Lantevan", "http://www.lantevan.example"));
-		xElement.Add(new XAttribute(XName.Get("xmlns", ""), "http://www.lantevan.example"));
-		XElement xElement2 = xElement;
-		XElement xElement3 = new XElement(XName.Get("Adaptive", "http://www.lantevan.example"));
-		XElement xElement4 = xElement3;
-		XElement xElement5 = new XElement(XName.Get("Stem", "http://www.lantevan.example"));
-		XElement xElement6 = xElement5;
-		XElement xElement7 = new XElement(XName.Get("StemKey", "http://www.lantevan.example"));
-		xElement7.Add("");
-		xElement6.Add(xElement7);
-		XElement xElement8 = xElement5;
-		XElement xElement9 = new XElement(XName.Get("StemNumber", "http://www.lantevan.example"));
-		xElement9.Add("");
-		xElement8.Add(xElement9);
-		XElement xElement10 = xElement5;
-		XElement xElement11 = new XElement(XName.Get("Log", "http://www.lantevan.example"));
-		XElement xElement12 = xElement11;
-		XElement xElement13 = new XElement(XName.Get("LogKey", "http://www.lantevan.example"));
-		xElement13.Add("");
-		xElement12.Add(xElement13);
-		XElement xElement14 = xElement11;
-		XElement xElement15 = new XElement(XName.Get("LogLength", "http://www.lantevan.example"));
-		xElement15.Add("");
-		xElement14.Add(xElement15);
-		XElement xElement16 = xElement11;
-		XElement xElement17 = new XElement(XName.Get("DiameterValue", "http://www.lantevan.example"));
-		xElement17.Add(new XAttribute(XName.Get("DiameterPosition", ""), ""));
-		xElement17.Add(new XAttribute(XName.Get("StemPosition", ""), ""));
-		xElement17.Add(new XAttribute(XName.Get("diameterMeasurementCategory", ""), ""));
-		xElement17.Add(new XAttribute(XName.Get("diameterType", ""), ""));
-		xElement17.Add(new XAttribute(XName.Get("rule", ""), ""));
-		xElement17.Add(new XAttribute(XName.Get("filter", ""), ""));
-		XElement xElement18 = xElement17;
-		XElement xElement19 = new XElement(XName.Get("Diameter", "http://www.lantevan.example"));
-		xElement19.Add("");
-		xElement18.Add(xElement19);
-		xElement16.Add(xElement17);
-		xElement10.Add(xElement11);
-		xElement4.Add(xElement5);
-		xElement2.Add(xElement3);
+		XElement malli = new XElement(XName.Get("Lantevan", "http://www.lantevan.example"));
+		malli.Add(new XAttribute(XName.Get("xmlns", ""), "http://www.lantevan.example"));
+		XElement adaptiveMalli = new XElement(XName.Get("Adaptive", "http://www.lantevan.example"));
+		XElement stemMalli = new XElement(XName.Get("Stem", "http://www.lantevan.example"));
+		XElement stemKey = new XElement(XName.Get("StemKey", "http://www.lantevan.example"));
+		stemKey.Add("");
+		stemMalli.Add(stemKey);
+		XElement stemNumber = new XElement(XName.Get("StemNumber", "http://www.lantevan.example"));
+		stemNumber.Add("");
+		stemMalli.Add(stemNumber);
+		XElement logMalli = new XElement(XName.Get("Log", "http://www.lantevan.example"));
+		XElement logKey = new XElement(XName.Get("LogKey", "http://www.lantevan.example"));
+		logKey.Add("");
+		logMalli.Add(logKey);
+		XElement logLength = new XElement(XName.Get("LogLength", "http://www.lantevan.example"));
+		logLength.Add("");
+		logMalli.Add(logLength);
+		XElement diameterMalli = new XElement(XName.Get("DiameterValue", "http://www.lantevan.example"));
+		diameterMalli.Add(new XAttribute(XName.Get("DiameterPosition", ""), ""));
+		diameterMalli.Add(new XAttribute(XName.Get("StemPosition", ""), ""));
+		diameterMalli.Add(new XAttribute(XName.Get("diameterMeasurementCategory", ""), ""));
+		diameterMalli.Add(new XAttribute(XName.Get("diameterType", ""), ""));
+		diameterMalli.Add(new XAttribute(XName.Get("rule", ""), ""));
+		diameterMalli.Add(new XAttribute(XName.Get("filter", ""), ""));
+		XElement diameter = new XElement(XName.Get("Diameter", "http://www.lantevan.example"));
+		diameter.Add("");
+		diameterMalli.Add(diameter);
+		logMalli.Add(diameterMalli);
+		stemMalli.Add(logMalli);
+		adaptiveMalli.Add(stemMalli);
+		malli.Add(adaptiveMalli);
 		XNamespace xNamespace = XNamespace.Get("http://www.lantevan.example");
-		XElement xElement20 = new XElement(xElement.Descendants(XName.Get("Stem", "http://www.lantevan.example")).ElementAtOrDefault(0));
-		XElement xElement21 = new XElement(xElement.Descendants(XName.Get("Log", "http://www.lantevan.example")).ElementAtOrDefault(0));
-		XElement xElement22 = new XElement(xElement.Descendants(XName.Get("DiameterValue", "http://www.lantevan.example")).ElementAtOrDefault(0));
+		XElement stemPohja = new XElement(malli.Descendants(XName.Get("Stem", "http://www.lantevan.example")).ElementAtOrDefault(0));
+		XElement logPohja = new XElement(malli.Descendants(XName.Get("Log", "http://www.lantevan.example")).ElementAtOrDefault(0));
+		XElement diameterPohja = new XElement(malli.Descendants(XName.Get("DiameterValue", "http://www.lantevan.example")).ElementAtOrDefault(0));
 		checked
 		{
 			try
@@ -1941,96 +1917,93 @@ public class lantevanLib_Adaptive
 					doc.Descendants(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("Extension", "urn:skogforsk:stanford2010")).Elements(XName.Get("Lantevan", "http://www.lantevan.example"))
 						.Remove();
 				}
-				IEnumerable<XElement> enumerable = from stems in doc.Descendants(XName.Get("ControlValues", "urn:skogforsk:stanford2010")).Elements(XName.Get("Stem", "urn:skogforsk:stanford2010"))
+				IEnumerable<XElement> rungot = from stems in doc.Descendants(XName.Get("ControlValues", "urn:skogforsk:stanford2010")).Elements(XName.Get("Stem", "urn:skogforsk:stanford2010"))
 					select stems;
-				foreach (XElement item in enumerable)
+				foreach (XElement stemXml in rungot)
 				{
-					XElement xElement23 = new XElement(xElement20);
-					InternalXmlHelper.set_Value(xElement23.Elements(XName.Get("StemKey", "http://www.lantevan.example")), InternalXmlHelper.get_Value(item.Elements(XName.Get("StemKey", "urn:skogforsk:stanford2010"))));
-					InternalXmlHelper.set_Value(xElement23.Elements(XName.Get("StemNumber", "http://www.lantevan.example")), InternalXmlHelper.get_Value(item.Elements(XName.Get("StemNumber", "urn:skogforsk:stanford2010"))));
-					IEnumerable<XElement> enumerable2 = from logs in item.Elements(XName.Get("SingleTreeProcessedStem", "urn:skogforsk:stanford2010")).Elements(XName.Get("Log", "urn:skogforsk:stanford2010"))
+					XElement stem = new XElement(stemPohja);
+					InternalXmlHelper.set_Value(stem.Elements(XName.Get("StemKey", "http://www.lantevan.example")), InternalXmlHelper.get_Value(stemXml.Elements(XName.Get("StemKey", "urn:skogforsk:stanford2010"))));
+					InternalXmlHelper.set_Value(stem.Elements(XName.Get("StemNumber", "http://www.lantevan.example")), InternalXmlHelper.get_Value(stemXml.Elements(XName.Get("StemNumber", "urn:skogforsk:stanford2010"))));
+					IEnumerable<XElement> polkyt = from logs in stemXml.Elements(XName.Get("SingleTreeProcessedStem", "urn:skogforsk:stanford2010")).Elements(XName.Get("Log", "urn:skogforsk:stanford2010"))
 						select logs;
-					int num = 1;
+					int polkky = 1;
 					// A stem that the adaptive mode did not process, as in the 10 cm mode, gets
 					// taulukko10.
-					if (!runkojenMittakohdat.TryGetValue(InternalXmlHelper.get_Value(item.Elements(XName.Get("StemKey", "urn:skogforsk:stanford2010"))), out List<defAdaptiivnen3> mittakohdat))
+					if (!runkojenMittakohdat.TryGetValue(InternalXmlHelper.get_Value(stemXml.Elements(XName.Get("StemKey", "urn:skogforsk:stanford2010"))), out List<defAdaptiivnen3> mittakohdat))
 					{
 						mittakohdat = taulukko10;
 					}
-					foreach (XElement item2 in enumerable2)
+					foreach (XElement logXml in polkyt)
 					{
-						XElement xElement24 = new XElement(xElement21);
-						bool flag = true;
-						InternalXmlHelper.set_Value(xElement24.Elements(XName.Get("LogKey", "http://www.lantevan.example")), InternalXmlHelper.get_Value(item2.Elements(XName.Get("LogKey", "urn:skogforsk:stanford2010"))));
-						IEnumerable<XElement> enumerable3 = from LogMeasurements in item2.Elements(XName.Get("LogMeasurement", "urn:skogforsk:stanford2010"))
+						XElement log = new XElement(logPohja);
+						bool ensimmainen = true;
+						InternalXmlHelper.set_Value(log.Elements(XName.Get("LogKey", "http://www.lantevan.example")), InternalXmlHelper.get_Value(logXml.Elements(XName.Get("LogKey", "urn:skogforsk:stanford2010"))));
+						IEnumerable<XElement> koneMittaukset = from LogMeasurements in logXml.Elements(XName.Get("LogMeasurement", "urn:skogforsk:stanford2010"))
 							where Operators.CompareString(InternalXmlHelper.get_AttributeValue(LogMeasurements, XName.Get("logMeasurementCategory", "")), "Machine", TextCompare: false) == 0
 							select LogMeasurements;
-						IEnumerable<XElement> enumerable4 = from LogMeasurements in enumerable3
-							select LogMeasurements;
-						foreach (XElement item3 in enumerable4)
+						foreach (XElement mittaus in koneMittaukset)
 						{
-							InternalXmlHelper.set_Value(xElement24.Elements(XName.Get("LogLength", "http://www.lantevan.example")), InternalXmlHelper.get_Value(item3.Elements(XName.Get("LogLength", "urn:skogforsk:stanford2010"))));
-							foreach (defAdaptiivnen3 item4 in mittakohdat)
+							InternalXmlHelper.set_Value(log.Elements(XName.Get("LogLength", "http://www.lantevan.example")), InternalXmlHelper.get_Value(mittaus.Elements(XName.Get("LogLength", "urn:skogforsk:stanford2010"))));
+							foreach (defAdaptiivnen3 mittakohta in mittakohdat)
 							{
 								// Logs are matched to points by order: the n-th Log element gets
 								// the points whose Polkky is n.
-								if (item4.Polkky == num)
+								if (mittakohta.Polkky == polkky)
 								{
-									XElement xElement25 = new XElement(xElement22);
-									InternalXmlHelper.set_AttributeValue(xElement25, XName.Get("DiameterPosition", ""), Conversions.ToString(item4.mkPolkky));
-									InternalXmlHelper.set_AttributeValue(xElement25, XName.Get("StemPosition", ""), Conversions.ToString(item4.mkRunko));
-									InternalXmlHelper.set_AttributeValue(xElement25, XName.Get("diameterMeasurementCategory", ""), "Average");
-									InternalXmlHelper.set_AttributeValue(xElement25, XName.Get("diameterType", ""), item4.mkTyyppi.ToString());
-									InternalXmlHelper.set_AttributeValue(xElement25, XName.Get("rule", ""), item4.mkRule.ToString());
-									InternalXmlHelper.set_AttributeValue(xElement25, XName.Get("filter", ""), item4.mkFilter.ToString());
-									xElement25.Value = Conversions.ToString(item4.lpm);
+									XElement diameterValue = new XElement(diameterPohja);
+									InternalXmlHelper.set_AttributeValue(diameterValue, XName.Get("DiameterPosition", ""), Conversions.ToString(mittakohta.mkPolkky));
+									InternalXmlHelper.set_AttributeValue(diameterValue, XName.Get("StemPosition", ""), Conversions.ToString(mittakohta.mkRunko));
+									InternalXmlHelper.set_AttributeValue(diameterValue, XName.Get("diameterMeasurementCategory", ""), "Average");
+									InternalXmlHelper.set_AttributeValue(diameterValue, XName.Get("diameterType", ""), mittakohta.mkTyyppi.ToString());
+									InternalXmlHelper.set_AttributeValue(diameterValue, XName.Get("rule", ""), mittakohta.mkRule.ToString());
+									InternalXmlHelper.set_AttributeValue(diameterValue, XName.Get("filter", ""), mittakohta.mkFilter.ToString());
+									diameterValue.Value = Conversions.ToString(mittakohta.lpm);
 									// The rule and filter attributes are written only for the
 									// simulator.
 									if (!simulator)
 									{
-										string[] array = new string[2] { "rule", "filter" };
-										foreach (string name in array)
+										string[] poistettavat = new string[2] { "rule", "filter" };
+										foreach (string name in poistettavat)
 										{
-											xElement25.Attribute(name).Remove();
+											diameterValue.Attribute(name).Remove();
 										}
 									}
-									xElement24.Add(xElement25);
+									log.Add(diameterValue);
 								}
 							}
 							// Removes the template's empty DiameterValue after the first Machine
 							// measurement.
-							if (flag)
+							if (ensimmainen)
 							{
-								flag = false;
-								xElement24.Elements(XName.Get("DiameterValue", "http://www.lantevan.example")).ElementAtOrDefault(0).Remove();
+								ensimmainen = false;
+								log.Elements(XName.Get("DiameterValue", "http://www.lantevan.example")).ElementAtOrDefault(0).Remove();
 							}
 						}
-						if (xElement23.Elements(XName.Get("Log", "http://www.lantevan.example")).Count() == 0)
+						if (stem.Elements(XName.Get("Log", "http://www.lantevan.example")).Count() == 0)
 						{
-							xElement23.Add(xElement24);
+							stem.Add(log);
 						}
 						else
 						{
-							xElement23.Descendants(XName.Get("Log", "http://www.lantevan.example")).LastOrDefault().AddAfterSelf(xElement24);
+							stem.Descendants(XName.Get("Log", "http://www.lantevan.example")).LastOrDefault().AddAfterSelf(log);
 						}
 						// Removes the placeholder Log cloned with the stem template.
-						if (num == 1)
+						if (polkky == 1)
 						{
-							xElement23.Descendants(XName.Get("Log", "http://www.lantevan.example")).ElementAtOrDefault(0).Remove();
+							stem.Descendants(XName.Get("Log", "http://www.lantevan.example")).ElementAtOrDefault(0).Remove();
 						}
-						num++;
+						polkky++;
 					}
 					// Single() needs exactly one Machine/Extension element. Otherwise it throws,
 					// the error is logged and no further stems are added.
 					doc.Descendants(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("Extension", "urn:skogforsk:stanford2010")).Single()
-						.Add(new XElement(xNamespace + "Lantevan", new XAttribute("xmlns", xNamespace.NamespaceName), new XElement(xNamespace + "Adaptive", new XAttribute("version", "0.4.0"), xElement23)));
+						.Add(new XElement(xNamespace + "Lantevan", new XAttribute("xmlns", xNamespace.NamespaceName), new XElement(xNamespace + "Adaptive", new XAttribute("version", VERSIO), stem)));
 				}
 			}
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				logAdaptive("Error making lantevan-extension, " + ex2.Message);
+				logAdaptive("Error making lantevan-extension, " + ex.Message);
 				ProjectData.ClearProjectError();
 			}
 		}
