@@ -20,7 +20,7 @@ namespace Lantevan
         /// Deletes the file only when its directory name contains "fromCaliper". InStr compares
         /// case-sensitively here, so other folders are left untouched.
         /// </summary>
-        private void poistaMergeHqc(FileInfo Problem) { if( Strings.InStr(Problem.DirectoryName, "fromCaliper") > 0 ) { File.Delete(Problem.FullName); } }
+        private void poistaMergeHqc(FileInfo tiedosto) { if( Strings.InStr(tiedosto.DirectoryName, "fromCaliper") > 0 ) { File.Delete(tiedosto.FullName); } }
         /// <summary>
         /// Merges every file in hqcPath that matches the pattern paate into the file holding the
         /// highest stem key, and returns the resulting path. The result is an empty string when no
@@ -56,11 +56,11 @@ namespace Lantevan
                 foreach (var i in merges)
                 {
                     // tiedostot systemaattisesti
-                    var Problem = new FileInfo(i);
-                    XDocument doc = XDocument.Load(Problem.FullName);
+                    var tiedosto = new FileInfo(i);
+                    XDocument doc = XDocument.Load(tiedosto.FullName);
                     var tmp = new hqcMerge();
                     int runkoIndeksi = 0;
-                    tmp.hqcFile = Problem.FullName;
+                    tmp.hqcFile = tiedosto.FullName;
                     tmp.done = false ;
                     tmp.stemKeys =new List<string>();
                     //  Seuraava jakaa kaikki XML elementiin "StemKey" kuuluvat
@@ -80,7 +80,7 @@ namespace Lantevan
                                 // The base file is the one holding the largest numeric StemKey.
                                 // The comparison is strict, so on a tie the file read first stays
                                 // the base. Other files are merged into it.
-                                merge = Problem.FullName;
+                                merge = tiedosto.FullName;
                             }
                             
                         }
@@ -154,151 +154,151 @@ namespace Lantevan
                             // appended to virheStr.
                             if (Operators.CompareString(messageTypeS, messageType, false) == 0 & Operators.CompareString(version2S, version2, false) == 0 & Operators.CompareString(CountryCodeS, CountryCode, false) == 0 & Operators.CompareString(machineKeyS, machineKey, false) == 0)
                             {
-                                IEnumerable<XElement> summalist33, summalist44;
+                                IEnumerable<XElement> perusRyhmat, uudetRyhmat;
                                 // Below version 3, SpeciesGroupDefinition sits under
                                 // Machine/ControlValues. From 3 on it sits directly under Machine.
                                 // Both documents are read with the single file's version.
                                 if (version < 3d)
                                 {
-                                    summalist33 = from speciesGroupKeys in MainHqc.Elements(XName.Get("HarvestingQualityControl", "urn:skogforsk:stanford2010")).Elements(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("ControlValues", "urn:skogforsk:stanford2010")).Elements(XName.Get("SpeciesGroupDefinition", "urn:skogforsk:stanford2010"))
+                                    perusRyhmat = from speciesGroupKeys in MainHqc.Elements(XName.Get("HarvestingQualityControl", "urn:skogforsk:stanford2010")).Elements(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("ControlValues", "urn:skogforsk:stanford2010")).Elements(XName.Get("SpeciesGroupDefinition", "urn:skogforsk:stanford2010"))
                                                   select speciesGroupKeys;
                                 }
                                 else
                                 {
-                                    summalist33 = from speciesGroupKeys in MainHqc.Elements(XName.Get("HarvestingQualityControl", "urn:skogforsk:stanford2010")).Elements(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("SpeciesGroupDefinition", "urn:skogforsk:stanford2010"))
+                                    perusRyhmat = from speciesGroupKeys in MainHqc.Elements(XName.Get("HarvestingQualityControl", "urn:skogforsk:stanford2010")).Elements(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("SpeciesGroupDefinition", "urn:skogforsk:stanford2010"))
                                                   select speciesGroupKeys;
                                 }
 
                                 if (version < 3d)
                                 {
-                                    summalist44 = from speciesGroupKeys in singleHqc.Elements(XName.Get("HarvestingQualityControl", "urn:skogforsk:stanford2010")).Elements(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("ControlValues", "urn:skogforsk:stanford2010")).Elements(XName.Get("SpeciesGroupDefinition", "urn:skogforsk:stanford2010"))
+                                    uudetRyhmat = from speciesGroupKeys in singleHqc.Elements(XName.Get("HarvestingQualityControl", "urn:skogforsk:stanford2010")).Elements(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("ControlValues", "urn:skogforsk:stanford2010")).Elements(XName.Get("SpeciesGroupDefinition", "urn:skogforsk:stanford2010"))
                                                   select speciesGroupKeys;
                                 }
                                 else
                                 {
-                                    summalist44 = from speciesGroupKeys in singleHqc.Elements(XName.Get("HarvestingQualityControl", "urn:skogforsk:stanford2010")).Elements(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("SpeciesGroupDefinition", "urn:skogforsk:stanford2010"))
+                                    uudetRyhmat = from speciesGroupKeys in singleHqc.Elements(XName.Get("HarvestingQualityControl", "urn:skogforsk:stanford2010")).Elements(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("SpeciesGroupDefinition", "urn:skogforsk:stanford2010"))
                                                   select speciesGroupKeys;
                                 }
 
-                                foreach (var w2 in summalist44)
+                                foreach (var uusiAlkio in uudetRyhmat)
                                 {
-                                    bool D1 = false;
+                                    bool loytyi = false;
                                     // A fresh enumerator over the lazy query is needed for each
                                     // candidate. The query is re-run against MainHqc, so groups
                                     // added earlier in this loop are already seen, and a key
                                     // repeated inside the single file is added only once.
-                                    temp = summalist33.GetEnumerator();
+                                    temp = perusRyhmat.GetEnumerator();
                                     while (temp.MoveNext())
                                     {
-                                        var w3 = (temp.Current);
-                                        if (Operators.CompareString(Lantevan.My.InternalXmlHelper.get_Value(w2.Elements(XName.Get("SpeciesGroupKey", "urn:skogforsk:stanford2010"))), Lantevan.My.InternalXmlHelper.get_Value(w3.Elements(XName.Get("SpeciesGroupKey", "urn:skogforsk:stanford2010"))), false) == 0)
+                                        var perusAlkio = temp.Current;
+                                        if (Operators.CompareString(Lantevan.My.InternalXmlHelper.get_Value(uusiAlkio.Elements(XName.Get("SpeciesGroupKey", "urn:skogforsk:stanford2010"))), Lantevan.My.InternalXmlHelper.get_Value(perusAlkio.Elements(XName.Get("SpeciesGroupKey", "urn:skogforsk:stanford2010"))), false) == 0)
                                         {
-                                            D1 = true;
+                                            loytyi = true;
                                             break;
                                         }
                                     }
-                                    if (!D1)
+                                    if (!loytyi)
                                     {
                                         // A new group goes after the last existing
                                         // SpeciesGroupDefinition anywhere in the base, so the base
                                         // must already have at least one.
-                                        MainHqc.Descendants(XName.Get("SpeciesGroupDefinition", "urn:skogforsk:stanford2010")).LastOrDefault().AddAfterSelf(w2);
+                                        MainHqc.Descendants(XName.Get("SpeciesGroupDefinition", "urn:skogforsk:stanford2010")).LastOrDefault().AddAfterSelf(uusiAlkio);
                                     }
                                 }
                                 // Lisää Products
-                                IEnumerable<XElement> summalist32,summalist2;
+                                IEnumerable<XElement> perusAlkiot,uudetAlkiot;
 
-                                summalist32 = from ProductKeys in MainHqc.Elements(XName.Get("HarvestingQualityControl", "urn:skogforsk:stanford2010")).Elements(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("ControlValues", "urn:skogforsk:stanford2010")).Elements(XName.Get("ProductDefinition", "urn:skogforsk:stanford2010"))
+                                perusAlkiot = from ProductKeys in MainHqc.Elements(XName.Get("HarvestingQualityControl", "urn:skogforsk:stanford2010")).Elements(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("ControlValues", "urn:skogforsk:stanford2010")).Elements(XName.Get("ProductDefinition", "urn:skogforsk:stanford2010"))
                                               select ProductKeys;
 
-                                summalist2 = from ProductKeys in singleHqc.Elements(XName.Get("HarvestingQualityControl", "urn:skogforsk:stanford2010")).Elements(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("ControlValues", "urn:skogforsk:stanford2010")).Elements(XName.Get("ProductDefinition", "urn:skogforsk:stanford2010"))
+                                uudetAlkiot = from ProductKeys in singleHqc.Elements(XName.Get("HarvestingQualityControl", "urn:skogforsk:stanford2010")).Elements(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("ControlValues", "urn:skogforsk:stanford2010")).Elements(XName.Get("ProductDefinition", "urn:skogforsk:stanford2010"))
                                              select ProductKeys;
 
-                                foreach (var w2 in summalist2)
+                                foreach (var uusiAlkio in uudetAlkiot)
                                 {
-                                    bool w = false;
-                                    temp = summalist32.GetEnumerator();
+                                    bool loytyi = false;
+                                    temp = perusAlkiot.GetEnumerator();
                                     while (temp.MoveNext())
                                     {
-                                        var w3 = (temp.Current);
-                                        if (Operators.CompareString(Lantevan.My.InternalXmlHelper.get_Value(w2.Elements(XName.Get("ProductKey", "urn:skogforsk:stanford2010"))), Lantevan.My.InternalXmlHelper.get_Value(w3.Elements(XName.Get("ProductKey", "urn:skogforsk:stanford2010"))), false) == 0)
+                                        var perusAlkio = temp.Current;
+                                        if (Operators.CompareString(Lantevan.My.InternalXmlHelper.get_Value(uusiAlkio.Elements(XName.Get("ProductKey", "urn:skogforsk:stanford2010"))), Lantevan.My.InternalXmlHelper.get_Value(perusAlkio.Elements(XName.Get("ProductKey", "urn:skogforsk:stanford2010"))), false) == 0)
                                         {
-                                            w = true;
+                                            loytyi = true;
                                             break;
                                         }
                                     }
-                                    if (!w)
+                                    if (!loytyi)
                                     {
-                                        MainHqc.Descendants(XName.Get("ProductDefinition", "urn:skogforsk:stanford2010")).LastOrDefault().AddAfterSelf(w2);
+                                        MainHqc.Descendants(XName.Get("ProductDefinition", "urn:skogforsk:stanford2010")).LastOrDefault().AddAfterSelf(uusiAlkio);
                                     }
                                 }
 
                                 // Lisää Objects
-                                summalist32 = from ObjectKeys in MainHqc.Elements(XName.Get("HarvestingQualityControl", "urn:skogforsk:stanford2010")).Elements(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("ControlValues", "urn:skogforsk:stanford2010")).Elements(XName.Get("ObjectDefinition", "urn:skogforsk:stanford2010"))
+                                perusAlkiot = from ObjectKeys in MainHqc.Elements(XName.Get("HarvestingQualityControl", "urn:skogforsk:stanford2010")).Elements(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("ControlValues", "urn:skogforsk:stanford2010")).Elements(XName.Get("ObjectDefinition", "urn:skogforsk:stanford2010"))
                                               select ObjectKeys;
 
-                                summalist2 = from ObjectKeys in singleHqc.Elements(XName.Get("HarvestingQualityControl", "urn:skogforsk:stanford2010")).Elements(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("ControlValues", "urn:skogforsk:stanford2010")).Elements(XName.Get("ObjectDefinition", "urn:skogforsk:stanford2010"))
+                                uudetAlkiot = from ObjectKeys in singleHqc.Elements(XName.Get("HarvestingQualityControl", "urn:skogforsk:stanford2010")).Elements(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("ControlValues", "urn:skogforsk:stanford2010")).Elements(XName.Get("ObjectDefinition", "urn:skogforsk:stanford2010"))
                                              select ObjectKeys;
 
-                                foreach (var w2 in summalist2)
+                                foreach (var uusiAlkio in uudetAlkiot)
                                 {
-                                    bool w = false;
-                                    temp = summalist32.GetEnumerator();
+                                    bool loytyi = false;
+                                    temp = perusAlkiot.GetEnumerator();
                                     while (temp.MoveNext())
                                     {
-                                        var w3 = (temp.Current);
-                                        if (Operators.CompareString(Lantevan.My.InternalXmlHelper.get_Value(w2.Elements(XName.Get("ObjectKey", "urn:skogforsk:stanford2010"))), Lantevan.My.InternalXmlHelper.get_Value(w3.Elements(XName.Get("ObjectKey", "urn:skogforsk:stanford2010"))), false) == 0)
+                                        var perusAlkio = temp.Current;
+                                        if (Operators.CompareString(Lantevan.My.InternalXmlHelper.get_Value(uusiAlkio.Elements(XName.Get("ObjectKey", "urn:skogforsk:stanford2010"))), Lantevan.My.InternalXmlHelper.get_Value(perusAlkio.Elements(XName.Get("ObjectKey", "urn:skogforsk:stanford2010"))), false) == 0)
                                         {
-                                            w = true;
+                                            loytyi = true;
                                             break;
                                         }
                                     }
-                                    if (!w)
+                                    if (!loytyi)
                                     {
                                         // With the objects, or after the products where the base has none.
-                                        (MainHqc.Descendants(XName.Get("ObjectDefinition", "urn:skogforsk:stanford2010")).LastOrDefault() ?? MainHqc.Descendants(XName.Get("ProductDefinition", "urn:skogforsk:stanford2010")).LastOrDefault()).AddAfterSelf(w2);
+                                        (MainHqc.Descendants(XName.Get("ObjectDefinition", "urn:skogforsk:stanford2010")).LastOrDefault() ?? MainHqc.Descendants(XName.Get("ProductDefinition", "urn:skogforsk:stanford2010")).LastOrDefault()).AddAfterSelf(uusiAlkio);
                                     }
                                 }
 
                                 // Lisää runkotreet
-                                summalist32 = from SKeys in MainHqc.Elements(XName.Get("HarvestingQualityControl", "urn:skogforsk:stanford2010")).Elements(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("ControlValues", "urn:skogforsk:stanford2010")).Elements(XName.Get("Stem", "urn:skogforsk:stanford2010"))
+                                perusAlkiot = from SKeys in MainHqc.Elements(XName.Get("HarvestingQualityControl", "urn:skogforsk:stanford2010")).Elements(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("ControlValues", "urn:skogforsk:stanford2010")).Elements(XName.Get("Stem", "urn:skogforsk:stanford2010"))
                                               select SKeys;
 
-                                summalist2 = from SKeys in singleHqc.Elements(XName.Get("HarvestingQualityControl", "urn:skogforsk:stanford2010")).Elements(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("ControlValues", "urn:skogforsk:stanford2010")).Elements(XName.Get("Stem", "urn:skogforsk:stanford2010"))
+                                uudetAlkiot = from SKeys in singleHqc.Elements(XName.Get("HarvestingQualityControl", "urn:skogforsk:stanford2010")).Elements(XName.Get("Machine", "urn:skogforsk:stanford2010")).Elements(XName.Get("ControlValues", "urn:skogforsk:stanford2010")).Elements(XName.Get("Stem", "urn:skogforsk:stanford2010"))
                                              select SKeys;
 
-                                foreach (var w2 in summalist2)
+                                foreach (var uusiAlkio in uudetAlkiot)
                                 {
-                                    bool w = false;
-                                    temp = summalist32.GetEnumerator();
+                                    bool loytyi = false;
+                                    temp = perusAlkiot.GetEnumerator();
                                     while (temp.MoveNext())
                                     {
-                                        var w3 = (temp.Current);
-                                        if (Operators.CompareString(Lantevan.My.InternalXmlHelper.get_Value(w2.Elements(XName.Get("StemKey", "urn:skogforsk:stanford2010"))), Lantevan.My.InternalXmlHelper.get_Value(w3.Elements(XName.Get("StemKey", "urn:skogforsk:stanford2010"))), false) == 0)
+                                        var perusAlkio = temp.Current;
+                                        if (Operators.CompareString(Lantevan.My.InternalXmlHelper.get_Value(uusiAlkio.Elements(XName.Get("StemKey", "urn:skogforsk:stanford2010"))), Lantevan.My.InternalXmlHelper.get_Value(perusAlkio.Elements(XName.Get("StemKey", "urn:skogforsk:stanford2010"))), false) == 0)
                                         {
-                                            w = true;
+                                            loytyi = true;
                                             break;
                                         }
                                     }
-                                    if (!w)
+                                    if (!loytyi)
                                     {
                                         var OK = false;
-                                        foreach (var w3 in summalist32)
+                                        foreach (var perusAlkio in perusAlkiot)
                                         {
                                             // Stem keys are parsed as integers here, so a
                                             // non-numeric key throws. If the new key is greater
                                             // than any existing stem, it is placed before the last
                                             // Stem. Otherwise it goes after the last Stem.
-                                            if (Conversions.ToInteger(Lantevan.My.InternalXmlHelper.get_Value(w2.Elements(XName.Get("StemKey", "urn:skogforsk:stanford2010")))) > Conversions.ToInteger(Lantevan.My.InternalXmlHelper.get_Value(w3.Elements(XName.Get("StemKey", "urn:skogforsk:stanford2010")))))
+                                            if (Conversions.ToInteger(Lantevan.My.InternalXmlHelper.get_Value(uusiAlkio.Elements(XName.Get("StemKey", "urn:skogforsk:stanford2010")))) > Conversions.ToInteger(Lantevan.My.InternalXmlHelper.get_Value(perusAlkio.Elements(XName.Get("StemKey", "urn:skogforsk:stanford2010")))))
                                             {
-                                                MainHqc.Descendants(XName.Get("Stem", "urn:skogforsk:stanford2010")).LastOrDefault().AddBeforeSelf(w2);
+                                                MainHqc.Descendants(XName.Get("Stem", "urn:skogforsk:stanford2010")).LastOrDefault().AddBeforeSelf(uusiAlkio);
                                                 OK = true;
                                                 break; 
                                             }
                                         }
                                         if(!OK)
                                         {
-                                            MainHqc.Descendants(XName.Get("Stem", "urn:skogforsk:stanford2010")).LastOrDefault().AddAfterSelf(w2);
+                                            MainHqc.Descendants(XName.Get("Stem", "urn:skogforsk:stanford2010")).LastOrDefault().AddAfterSelf(uusiAlkio);
                                         }
                                     }
                                 }
@@ -320,13 +320,13 @@ namespace Lantevan
         }
         protected internal double GetDouble(string doublestring)
         {
-            double D1;
+            double arvo;
             string DecSep = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator;
             // Both '.' and ',' become the culture separator, so "1.5" and "1,5" read alike. A
             // string holding both, such as "1,234.5", ends up with two separators and fails to
             // parse. A failed parse returns 0.
-            double.TryParse(Strings.Replace(Strings.Replace(doublestring,".",DecSep,1,-1,CompareMethod.Binary),",",DecSep,1,-1,CompareMethod.Binary), out D1);
-            return D1;
+            double.TryParse(Strings.Replace(Strings.Replace(doublestring,".",DecSep,1,-1,CompareMethod.Binary),",",DecSep,1,-1,CompareMethod.Binary), out arvo);
+            return arvo;
         }
         /// <summary>
         /// Fills kertoimet with the butt-end profile parameter values of the stem's species group.
@@ -385,7 +385,6 @@ namespace Lantevan
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception e2 = ex;
                 ProjectData.ClearProjectError();
             }
 
@@ -394,7 +393,7 @@ namespace Lantevan
         /// <summary>
         /// Returns the position of Code in the list, 0 to 13, or 99 when it is not listed.
         /// </summary>
-        protected internal byte convertCounryCode(string Code)
+        protected internal byte convertCountryCode(string Code)
         {
             string[] CountryCodes = { "246", "752", "826", "276", "250","724","643","840","616","076","233","428","440","203"};
             byte ret = 99;
@@ -449,9 +448,9 @@ namespace Lantevan
             logMeasurementCategory.M1 = false;
             logMeasurementCategory.M2 = false;
             logMeasurementCategory.M3 = false;
-            var summalist2 = from stemKey in doc.Descendants(XName.Get("LogMeasurement", "urn:skogforsk:stanford2010"))
+            var uudetAlkiot = from stemKey in doc.Descendants(XName.Get("LogMeasurement", "urn:skogforsk:stanford2010"))
                          select stemKey;
-            foreach (var d in summalist2)
+            foreach (var d in uudetAlkiot)
             {
                 if (Operators.CompareString(Lantevan.My.InternalXmlHelper.get_AttributeValue(d, XName.Get("logMeasurementCategory", "")), "Machine", false) == 0)
                 {
