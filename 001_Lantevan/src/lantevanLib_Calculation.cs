@@ -35,12 +35,12 @@ namespace Lantevan
             int i;
             double l, tj, o;
             double[] rawcon = new double[13];
-            lantevanLib_HqcHandling HCs = new lantevanLib_HqcHandling();
+            lantevanLib_HqcHandling hqcHandling = new lantevanLib_HqcHandling();
             l = wLpmD13_mm / 10.0d;
             tj = l;
             o = iEtaisyys_cm / 100.0d;
             for (i = 0; i <= 11; i++)
-                rawcon[i] = HCs.GetDouble(tk[i]);
+                rawcon[i] = hqcHandling.GetDouble(tk[i]);
             // Only the polynomial input is capped at 45; tj keeps the uncapped value for the final
             // scaling.
             if (l > 45)

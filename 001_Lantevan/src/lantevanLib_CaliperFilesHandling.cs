@@ -16,8 +16,8 @@ namespace Lantevan
         {
             // Starts true, so the result is true whenever reading succeeds, even with no marker
             // (Lines then stays empty).
-            bool s2 = true;
-            bool e2 = false;
+            bool onnistui = true;
+            bool merkkiLoytyi = false;
             string temp = "";
             Lines.Clear();
 
@@ -32,22 +32,22 @@ namespace Lantevan
                     temp = sr.ReadLine();
                     if (temp != null)
                     {
-                        if (e2)
+                        if (merkkiLoytyi)
                         {
                             Lines.Add(temp);
                         }
 
                         if (Operators.CompareString(Strings.Mid(temp, 1, 2), "S9", false) == 0)
                         {
-                            e2 = true;
+                            merkkiLoytyi = true;
                         }
                     }
                 }
                 while (temp != null);
 
-                if (e2)
+                if (merkkiLoytyi)
                 {
-                    s2 = true;
+                    onnistui = true;
                 }
 
                 sr.Close();
@@ -55,16 +55,15 @@ namespace Lantevan
             catch (System.Exception ex2)
             {
                 ProjectData.SetProjectError(ex2);
-                System.Exception e = ex2;
-                s2 = false;
+                onnistui = false;
                 if (ex != null)
                 {
-                    ex = e;
+                    ex = ex2;
                 }
                 ProjectData.ClearProjectError();
             }
 
-            return s2;
+            return onnistui;
         }
     }
 }

@@ -62,7 +62,6 @@ namespace Lantevan
         protected internal string CreateBackupFromFolders_V001(string SourceFolder, string DestinationFolder, string[] paths)
         {
             string stemp = "";
-            var timet = DateTime.Now;
             string path = DestinationFolder + @"\" + "hcltemp";
             if (Directory.Exists(path))
             {
@@ -82,10 +81,10 @@ namespace Lantevan
                         Directory.CreateDirectory(newdir);
                     }
                     string[] files = Directory.GetFiles(SourceFolder + paths[i], "*.*");
-                    foreach (var s1 in files)
+                    foreach (var tiedosto in files)
                     {
-                        var s2 = new FileInfo(s1);
-                        s2.CopyTo(newdir + @"\" + s2.Name);
+                        var info = new FileInfo(tiedosto);
+                        info.CopyTo(newdir + @"\" + info.Name);
                     }
                 }
 
@@ -171,7 +170,6 @@ namespace Lantevan
                 catch (Exception ex)
                 {
                     ProjectData.SetProjectError(ex);
-                    Exception e2 = ex;
                     // c counts failures such as the file being locked or missing; e counts
                     // not-ready states.
                     if (toiminto1 == 0) // parsintayritykset
@@ -234,18 +232,18 @@ namespace Lantevan
                 // M3 tarvitsee tarkistuksen että on ainakin 2-32 eli muita filejä kun .120-filet jos yhtikään.
                 if (M3Check)
                 {
-                    bool MoreThen120 = false;
-                    foreach (var S1 in files)
+                    bool MoreThan120 = false;
+                    foreach (var tiedosto in files)
                     {
-                        var s3 = new FileInfo(S1);
-                        if (!s3.Extension.Contains("120"))
+                        var info = new FileInfo(tiedosto);
+                        if (!info.Extension.Contains("120"))
                         {
-                            MoreThen120 = true;
+                            MoreThan120 = true;
                             break;
                         }
                     }
 
-                    return MoreThen120;
+                    return MoreThan120;
                 }
                 else
                 {

@@ -44,10 +44,9 @@ namespace Lantevan
             catch (Exception ex2)
             {
                 ProjectData.SetProjectError(ex2);
-                System.Exception e = ex2;
                 if (ex != null)
                 {
-                    ex = e;
+                    ex = ex2;
                 }
                 ProjectData.ClearProjectError();
             }

@@ -11,17 +11,17 @@ namespace Lantevan
         /// </summary>
         protected internal string charToStr_V001(char[] data)
         {
-            string output10 = new string(data);
-            int ultimate = data.Length - 1;
-            for (ultimate = data.Length - 1; ultimate >= 1; ultimate += -1)
+            string teksti = new string(data);
+            int viimeinen = data.Length - 1;
+            for (viimeinen = data.Length - 1; viimeinen >= 1; viimeinen += -1)
             {
-                if (data[ultimate] > '\0')
+                if (data[viimeinen] > '\0')
                 {
                     break;
                 }
             }
 
-            return Strings.Left(output10, ultimate + 1);
+            return Strings.Left(teksti, viimeinen + 1);
         }
 
         protected internal byte[] switchBytes_V001(int l)

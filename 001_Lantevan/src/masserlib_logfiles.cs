@@ -40,20 +40,19 @@ namespace Lantevan
                 {
                     // FileLen throws on a missing log, which skips rotation and leaves preline
                     // empty.
-                    long log_lenght = FileSystem.FileLen(logpath);
-                    if (log_lenght > 1024 * _LogFileMaxSize_Kb)
+                    long log_length = FileSystem.FileLen(logpath);
+                    if (log_length > 1024 * _LogFileMaxSize_Kb)
                     {
                         // The old backup is removed first because File.Copy does not overwrite.
                         System.IO.File.Delete(backlogpath);
                         System.IO.File.Copy(logpath, backlogpath);
                         System.IO.File.Delete(logpath);
-                        preline = "Log file deleted, size was " + Conversions.ToString(log_lenght) + " bytes";
+                        preline = "Log file deleted, size was " + Conversions.ToString(log_length) + " bytes";
                     }
                 }
                 catch (Exception ex)
                 {
                     ProjectData.SetProjectError(ex);
-                    Exception ex2 = ex;
                     preline = "";
                     ProjectData.ClearProjectError();
                 }
@@ -87,7 +86,6 @@ namespace Lantevan
                 catch (Exception ex)
                 {
                     ProjectData.SetProjectError(ex);
-                    Exception ex3 = ex;
                     preline = "";
                     ProjectData.ClearProjectError();
                 }
