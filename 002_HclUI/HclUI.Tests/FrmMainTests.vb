@@ -92,7 +92,7 @@ Public Class FrmMainTests
             Assert.Equal("Start", form.btnStart.Text)
 
             ' An engine library that can't be read stops the start with the reason in the log.
-            form.CheckBox3.Checked = True
+            form.chkShowDebugWindow.Checked = True
             Dim dll = Path.Combine(Application.StartupPath, "LantevanHcl.dll")
             File.Move(dll, dll & ".away")
             Try
@@ -101,7 +101,7 @@ Public Class FrmMainTests
             Finally
                 File.Move(dll & ".away", dll)
             End Try
-            Assert.Contains("LantevanHcl.dll", form.TextBox1.Text)
+            Assert.Contains("LantevanHcl.dll", form.txtDebugWindow.Text)
             Assert.Equal("Start", form.btnStart.Text)
         Finally
             form.Close()

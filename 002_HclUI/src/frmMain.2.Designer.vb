@@ -7,7 +7,7 @@ Partial Class frmMain
     Friend WithEvents systemTrayMenuOpen As ToolStripMenuItem
     Friend WithEvents systemTrayMenuStartStop As ToolStripMenuItem
     Friend WithEvents systemTrayMenuExit As ToolStripMenuItem
-    Friend WithEvents TextBox1 As TextBox
+    Friend WithEvents txtDebugWindow As TextBox
     Friend WithEvents SerialPort1 As IO.Ports.SerialPort
     Friend WithEvents StatusStrip1 As StatusStrip
     Friend WithEvents ToolStripStatusLabel1 As ToolStripStatusLabel
@@ -40,7 +40,7 @@ Partial Class frmMain
     Friend WithEvents Button12 As Button
     Friend WithEvents Button5 As Button
     Friend WithEvents Button6 As Button
-    Friend WithEvents TextBox3 As TextBox
+    Friend WithEvents txtCaliperApplicationFolder As TextBox
     Friend WithEvents Label5 As Label
     Friend WithEvents Button4 As Button
     Friend WithEvents Button1 As Button

@@ -135,7 +135,7 @@ Partial Public Class frmMain
         txtPathWriteTo.Text = settings.caliperOutputFolder
         txtPathReadFromAuditor.Text = settings.caliperControl_InputFolder
         txtPathWriteToAuditor.Text = settings.caliperControl_OutputFolder
-        TextBox3.Text = settings.caliperApplicationFileFolder
+        txtCaliperApplicationFolder.Text = settings.caliperApplicationFileFolder
     End Sub
     Private Sub saveSettings()
         ' The combo index maps to serialports only because muodostaSarjaporttiCombo adds exactly
@@ -145,7 +145,7 @@ Partial Public Class frmMain
         settings.caliperControl_OutputFolder = txtPathWriteToAuditor.Text
         settings.caliperInputFolder = txtPathReadFrom.Text
         settings.caliperOutputFolder = txtPathWriteTo.Text
-        settings.caliperApplicationFileFolder = TextBox3.Text
+        settings.caliperApplicationFileFolder = txtCaliperApplicationFolder.Text
         TallennaAsetukset(settings, 0)
     End Sub
 
@@ -226,11 +226,11 @@ Partial Public Class frmMain
     Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
         'TEMP------------------------------------------------------------------------------------------
         If Hcl.ReadSettingsFromCaliper() Then
-            TextBox1.AppendText("Contrast = " & Hcl.Contrast & vbCrLf)
-            TextBox1.AppendText("MaxDiameterDifference = " & Hcl.MaxDiameterDifference & vbCrLf)
-            TextBox1.AppendText("Memory = " & Hcl.IsAutomaticMemoryResetEnabled & vbCrLf)
-            TextBox1.AppendText("TopDiameter = " & Hcl.IsTopDiameterEnabled & vbCrLf)
-            TextBox1.AppendText("CountryCode = " & Hcl.CountryCode & vbCrLf)
+            txtDebugWindow.AppendText("Contrast = " & Hcl.Contrast & vbCrLf)
+            txtDebugWindow.AppendText("MaxDiameterDifference = " & Hcl.MaxDiameterDifference & vbCrLf)
+            txtDebugWindow.AppendText("Memory = " & Hcl.IsAutomaticMemoryResetEnabled & vbCrLf)
+            txtDebugWindow.AppendText("TopDiameter = " & Hcl.IsTopDiameterEnabled & vbCrLf)
+            txtDebugWindow.AppendText("CountryCode = " & Hcl.CountryCode & vbCrLf)
         End If
 
         'end TEMP------------------------------------------------------------------------------------
@@ -247,21 +247,21 @@ Partial Public Class frmMain
         Hcl.UpdateCaliperApplication("")
     End Sub
 
-    Private Sub CheckBox3_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBox3.CheckedChanged
-        If CheckBox3.Checked Then
-            TextBox1.Visible = True
-            TextBox1.Width = 750
-            TextBox1.Height = 760
-            TextBox1.Top = 16
-            TextBox1.Left = 480
+    Private Sub CheckBox3_CheckedChanged(sender As Object, e As EventArgs) Handles chkShowDebugWindow.CheckedChanged
+        If chkShowDebugWindow.Checked Then
+            txtDebugWindow.Visible = True
+            txtDebugWindow.Width = 750
+            txtDebugWindow.Height = 760
+            txtDebugWindow.Top = 16
+            txtDebugWindow.Left = 480
             ' The debug size makes room for the log box placed at left 480.
             Me.Width = DEBUG_FORM_W
             Me.Height = DEBUG_FORM_H
         End If
-        If CheckBox3.Checked = False Then
+        If chkShowDebugWindow.Checked = False Then
             Me.Width = 500
             Me.Height = FORM_H
-            TextBox1.Visible = False
+            txtDebugWindow.Visible = False
         End If
     End Sub
 
@@ -331,9 +331,9 @@ Partial Public Class frmMain
                 ' Keeps only the digits after the first three characters, so "COM12a" becomes
                 ' "COM12" and rekisteri "12". A name with no digits there makes CInt below throw,
                 ' and it is not caught.
-                Dim aa As String = vali.Substring(3).ToCharArray
+                Dim merkit As String = vali.Substring(3).ToCharArray
                 vali = "COM"
-                For Each c As Char In aa
+                For Each c As Char In merkit
                     If Char.IsDigit(c) Then vali &= c.ToString
                 Next
                 curSerialPort.com = vali
@@ -412,7 +412,7 @@ Partial Public Class frmMain
 
 
     Private Sub Button4_Click(sender As Object, e As EventArgs) Handles Button4.Click
-        askFolder(TextBox3)
+        askFolder(txtCaliperApplicationFolder)
 
     End Sub
 
@@ -565,9 +565,9 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub checkBoxMenuSave_Click(sender As Object, e As EventArgs) Handles checkBoxMenuSave.Click
-        ' Six flags, one character each: CheckBox3, CheckBox2, fixed "1", fixed "0", CheckBox5,
+        ' Six flags, one character each: chkShowDebugWindow, CheckBox2, fixed "1", fixed "0", CheckBox5,
         ' fixed "0". Convert.ToInt32 turns True into 1.
-        saveCheckBoxsToRegistry("" & Convert.ToInt32(CheckBox3.Checked) & Convert.ToInt32(CheckBox2.Checked) &
+        saveCheckBoxsToRegistry("" & Convert.ToInt32(chkShowDebugWindow.Checked) & Convert.ToInt32(CheckBox2.Checked) &
                                 "1" & "0" &
                                 Convert.ToInt32(CheckBox5.Checked) & "0")
     End Sub
@@ -577,7 +577,7 @@ Partial Public Class frmMain
         ' Needs all six characters. Positions 2, 3 and 5 are not read back, and CBool turns "1"
         ' into True.
         If s.Length > 5 Then
-            CheckBox3.Checked = CBool(s(0).ToString)
+            chkShowDebugWindow.Checked = CBool(s(0).ToString)
             CheckBox2.Checked = CBool(s(1).ToString)
             CheckBox5.Checked = CBool(s(4).ToString)
         End If

@@ -17,7 +17,7 @@ Partial Class frmMain
     Friend WithEvents Label14 As Label
     Friend WithEvents chkSimulatorM2 As CheckBox
     Friend WithEvents chkSimulatorM3 As CheckBox
-    Friend WithEvents CheckBox3 As CheckBox
+    Friend WithEvents chkShowDebugWindow As CheckBox
     Friend WithEvents CheckBox5 As CheckBox
     Friend WithEvents CheckBox2 As CheckBox
     Friend WithEvents tabHCL As TabPage

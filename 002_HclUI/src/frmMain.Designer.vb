@@ -16,7 +16,7 @@ Partial Class frmMain
         Me.systemTrayMenuRestart = New System.Windows.Forms.ToolStripMenuItem()
         Me.systemTrayMenuShowReport = New System.Windows.Forms.ToolStripMenuItem()
         Me.systemTrayMenuExit = New System.Windows.Forms.ToolStripMenuItem()
-        Me.TextBox1 = New System.Windows.Forms.TextBox()
+        Me.txtDebugWindow = New System.Windows.Forms.TextBox()
         Me.checkBoxMenu = New System.Windows.Forms.ContextMenuStrip(Me.components)
         Me.listboxMenu = New System.Windows.Forms.ContextMenuStrip(Me.components)
         Me.OpenFileMenuItem = New System.Windows.Forms.ToolStripMenuItem()
@@ -47,7 +47,7 @@ Partial Class frmMain
         Me.Button12 = New System.Windows.Forms.Button()
         Me.Button5 = New System.Windows.Forms.Button()
         Me.Button6 = New System.Windows.Forms.Button()
-        Me.TextBox3 = New System.Windows.Forms.TextBox()
+        Me.txtCaliperApplicationFolder = New System.Windows.Forms.TextBox()
         Me.Label5 = New System.Windows.Forms.Label()
         Me.Button4 = New System.Windows.Forms.Button()
         Me.Button1 = New System.Windows.Forms.Button()
@@ -85,7 +85,7 @@ Partial Class frmMain
         Me.chkSimulatorM3 = New System.Windows.Forms.CheckBox()
         Me.TabAdaptiivinen = New System.Windows.Forms.TabPage()
         Me.chkEnableAdaptiivinen = New System.Windows.Forms.CheckBox()
-        Me.CheckBox3 = New System.Windows.Forms.CheckBox()
+        Me.chkShowDebugWindow = New System.Windows.Forms.CheckBox()
         Me.CheckBox5 = New System.Windows.Forms.CheckBox()
         Me.CheckBox2 = New System.Windows.Forms.CheckBox()
         Me.tabHCL = New System.Windows.Forms.TabPage()
@@ -232,14 +232,14 @@ Partial Class frmMain
         Me.systemTrayMenuExit.Size = New System.Drawing.Size(129, 24)
         Me.systemTrayMenuExit.Text = "Exit"
         '
-        'TextBox1
+        'txtDebugWindow
         '
-        Me.TextBox1.Location = New System.Drawing.Point(17, 473)
-        Me.TextBox1.Multiline = True
-        Me.TextBox1.Name = "TextBox1"
-        Me.TextBox1.ScrollBars = System.Windows.Forms.ScrollBars.Both
-        Me.TextBox1.Size = New System.Drawing.Size(124, 57)
-        Me.TextBox1.TabIndex = 16
+        Me.txtDebugWindow.Location = New System.Drawing.Point(17, 473)
+        Me.txtDebugWindow.Multiline = True
+        Me.txtDebugWindow.Name = "txtDebugWindow"
+        Me.txtDebugWindow.ScrollBars = System.Windows.Forms.ScrollBars.Both
+        Me.txtDebugWindow.Size = New System.Drawing.Size(124, 57)
+        Me.txtDebugWindow.TabIndex = 16
         '
         'checkBoxMenu
         '
@@ -335,7 +335,7 @@ Partial Class frmMain
         Me.tabSettings.ContextMenuStrip = Me.checkBoxMenu
         Me.tabSettings.Controls.Add(Me.chkErase)
         Me.tabSettings.Controls.Add(Me.TabControl2)
-        Me.tabSettings.Controls.Add(Me.CheckBox3)
+        Me.tabSettings.Controls.Add(Me.chkShowDebugWindow)
         Me.tabSettings.Controls.Add(Me.CheckBox5)
         Me.tabSettings.Controls.Add(Me.CheckBox2)
         Me.tabSettings.Location = New System.Drawing.Point(4, 29)
@@ -440,7 +440,7 @@ Partial Class frmMain
         Me.TabCaliper.Controls.Add(Me.Button12)
         Me.TabCaliper.Controls.Add(Me.Button5)
         Me.TabCaliper.Controls.Add(Me.Button6)
-        Me.TabCaliper.Controls.Add(Me.TextBox3)
+        Me.TabCaliper.Controls.Add(Me.txtCaliperApplicationFolder)
         Me.TabCaliper.Controls.Add(Me.Label5)
         Me.TabCaliper.Controls.Add(Me.Button4)
         Me.TabCaliper.Controls.Add(Me.Button1)
@@ -489,12 +489,12 @@ Partial Class frmMain
         Me.Button6.Text = "Update Caliper application"
         Me.Button6.UseVisualStyleBackColor = True
         '
-        'TextBox3
+        'txtCaliperApplicationFolder
         '
-        Me.TextBox3.Location = New System.Drawing.Point(7, 95)
-        Me.TextBox3.Name = "TextBox3"
-        Me.TextBox3.Size = New System.Drawing.Size(363, 26)
-        Me.TextBox3.TabIndex = 91
+        Me.txtCaliperApplicationFolder.Location = New System.Drawing.Point(7, 95)
+        Me.txtCaliperApplicationFolder.Name = "txtCaliperApplicationFolder"
+        Me.txtCaliperApplicationFolder.Size = New System.Drawing.Size(363, 26)
+        Me.txtCaliperApplicationFolder.TabIndex = 91
         '
         'Label5
         '
@@ -856,15 +856,15 @@ Partial Class frmMain
         Me.chkEnableAdaptiivinen.Text = "Adaptiivinen mittaus käytössä"
         Me.chkEnableAdaptiivinen.UseVisualStyleBackColor = True
         '
-        'CheckBox3
+        'chkShowDebugWindow
         '
-        Me.CheckBox3.AutoSize = True
-        Me.CheckBox3.Location = New System.Drawing.Point(7, 6)
-        Me.CheckBox3.Name = "CheckBox3"
-        Me.CheckBox3.Size = New System.Drawing.Size(190, 24)
-        Me.CheckBox3.TabIndex = 88
-        Me.CheckBox3.Text = "Show Debug Window"
-        Me.CheckBox3.UseVisualStyleBackColor = True
+        Me.chkShowDebugWindow.AutoSize = True
+        Me.chkShowDebugWindow.Location = New System.Drawing.Point(7, 6)
+        Me.chkShowDebugWindow.Name = "chkShowDebugWindow"
+        Me.chkShowDebugWindow.Size = New System.Drawing.Size(190, 24)
+        Me.chkShowDebugWindow.TabIndex = 88
+        Me.chkShowDebugWindow.Text = "Show Debug Window"
+        Me.chkShowDebugWindow.UseVisualStyleBackColor = True
         '
         'CheckBox5
         '
@@ -1441,7 +1441,7 @@ Partial Class frmMain
         Me.Controls.Add(Me.tcOffice)
         Me.Controls.Add(Me.StatusStrip1)
         Me.Controls.Add(Me.MenuStrip1)
-        Me.Controls.Add(Me.TextBox1)
+        Me.Controls.Add(Me.txtDebugWindow)
         Me.Controls.Add(Me.TabControl1)
         Me.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle

@@ -9,8 +9,6 @@ Imports Lantevan
 Partial Public Class frmMain
     Inherits Form
 
-    Dim hclTab As Integer = 0
-
     Public Sub New()
         InitializeComponent()
     End Sub
@@ -103,8 +101,8 @@ Partial Public Class frmMain
     Public Sub SetText(ByVal text As String)
         Dim s() As String
         s = Split(text, ";")
-        If CheckBox3.Checked = True And s(2) <> "" Then
-            TextBox1.AppendText(s(2) + vbNewLine)
+        If chkShowDebugWindow.Checked = True And s(2) <> "" Then
+            txtDebugWindow.AppendText(s(2) + vbNewLine)
         End If
         ' A status containing "Debug" is forced to level 1, which keeps it out of the status bar.
         ' It still reaches the log box.
@@ -267,7 +265,7 @@ Partial Public Class frmMain
         Hcl.InitializationSettings.LogFile = True
         Hcl.InitializationSettings.Debug = CheckBox5.Checked
         Hcl.InitializationSettings.TemporaryFolder = Application.StartupPath
-        Hcl.InitializationSettings.CaliperApplicationFolder = Me.TextBox3.Text
+        Hcl.InitializationSettings.CaliperApplicationFolder = Me.txtCaliperApplicationFolder.Text
         Hcl.InitializationSettings.MeasurementDeviceName = HarvesterModels.Hexagon
         Hcl.InitializationSettings.SchemaFolder = moSettings.settings.schemaFolder
         Hcl.InitializationSettings.AdaptiveMeasurement = False
@@ -369,18 +367,18 @@ Partial Public Class frmMain
     Private Function checkDLLVersion() As Boolean
         Dim retValue As Boolean = False
         Dim dllName As String = ""
-        Dim FileVersionInfo As FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(Application.StartupPath + "\LantevanHcl.dll")
+        Dim versionInfo As FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(Application.StartupPath + "\LantevanHcl.dll")
 
         ' Either of the two product versions is accepted. Any other product version blocks
         ' initialization.
-        If FileVersionInfo.ProductVersion = "Lantevan HCL Office" Then retValue = True
+        If versionInfo.ProductVersion = "Lantevan HCL Office" Then retValue = True
         dllName = "Lantevan HCL Office"
-        If FileVersionInfo.ProductVersion = "Lantevan HCL" Then retValue = True
+        If versionInfo.ProductVersion = "Lantevan HCL" Then retValue = True
         dllName = "Lantevan"
 
         If retValue = False Then
             MsgBox(LoadResString("Wrong_DLL"), MsgBoxStyle.Critical, Me.Text)
-            SetText("0;;UI=" + dllName + " And DLL=" + FileVersionInfo.ProductVersion)
+            SetText("0;;UI=" + dllName + " And DLL=" + versionInfo.ProductVersion)
         End If
         Return retValue
     End Function
@@ -397,9 +395,9 @@ Partial Public Class frmMain
         SaveSimulatorFile()
         initDLL()
         ' If the engine library can't be read, initialization fails with the reason in the log.
-        Dim FileVersionInfo As FileVersionInfo = Nothing
+        Dim versionInfo As FileVersionInfo = Nothing
         Try
-            FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(Application.StartupPath + "\LantevanHcl.dll")
+            versionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(Application.StartupPath + "\LantevanHcl.dll")
         Catch ex As Exception
             SetText("0;;" & ex.Message)
             Return success
@@ -407,7 +405,7 @@ Partial Public Class frmMain
 
         If Hcl.InitializationSettings.IsCaliperSimulationEnabled = True Then SetText("0;;Simulator initialized")
         SetText("0;;" & Application.StartupPath & ", " & Me.Text & ", " & Application.ProductVersion)
-        SetText("0;;" & FileVersionInfo.FileName + ", V" + FileVersionInfo.FileVersion + ", " & FileVersionInfo.ProductVersion)
+        SetText("0;;" & versionInfo.FileName + ", V" + versionInfo.FileVersion + ", " & versionInfo.ProductVersion)
 
         If checkDLLVersion() = True Then
             If Hcl.InitializeEngine = True Then
@@ -627,11 +625,9 @@ Partial Public Class frmMain
         Dim v1 As Integer
         Dim v2 As Integer
         Dim v3 As Integer
-        Dim v4 As Integer
         v1 = System.Diagnostics.FileVersionInfo.GetVersionInfo(Application.ExecutablePath).FileMajorPart
         v2 = System.Diagnostics.FileVersionInfo.GetVersionInfo(Application.ExecutablePath).FileMinorPart
         v3 = System.Diagnostics.FileVersionInfo.GetVersionInfo(Application.ExecutablePath).FileBuildPart
-        v4 = System.Diagnostics.FileVersionInfo.GetVersionInfo(Application.ExecutablePath).FilePrivatePart
         Dim fileV As String = Application.ProductVersion
         ' The form stays hidden while it is laid out. It is shown only after the Hcl handlers are
         ' attached.
