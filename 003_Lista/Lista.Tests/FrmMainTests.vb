@@ -121,7 +121,7 @@ Public Class FrmMainTests
         Dim memory = StartCaliper(71)
         Dim form = Started()
         form.luePtlLista(StandardList(), False)
-        Assert.Contains("PTL lista siirretty", Answered(Sub() form.ToolStripButton3.PerformClick()))
+        Assert.Contains("PTL lista siirretty", Answered(Sub() form.tsbSiirto.PerformClick()))
         form.Close()
 
         Dim sent = File.ReadAllBytes(Path.Combine(memory, "metsä_1.ptl"))
@@ -139,13 +139,13 @@ Public Class FrmMainTests
         Dim form = Started()
         ' A row ticked before any list was opened has nothing to send.
         form.fpPtlLista.Sheets(0).Cells(1, 0).Value = True
-        Assert.Equal("", Answered(Sub() form.ToolStripButton3.PerformClick()))
+        Assert.Equal("", Answered(Sub() form.tsbSiirto.PerformClick()))
         form.luePtlLista(StandardList(), False)
-        Assert.Contains("Tarkista onko kaapeli kytketty", Answered(Sub() form.ToolStripButton3.PerformClick()))
+        Assert.Contains("Tarkista onko kaapeli kytketty", Answered(Sub() form.tsbSiirto.PerformClick()))
         StartCaliper(72)
         ' A name over 20 characters shifts the header, and the caliper refuses the list.
         form.txtListanNimi.Text = "a name far over twenty characters"
-        Assert.Contains("PTL listan siirto epäonnistui", Answered(Sub() form.ToolStripButton3.PerformClick()))
+        Assert.Contains("PTL listan siirto epäonnistui", Answered(Sub() form.tsbSiirto.PerformClick()))
         form.Close()
     End Sub
 End Class

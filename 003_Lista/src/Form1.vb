@@ -9,10 +9,10 @@ Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
     Friend WithEvents ToolStrip1 As System.Windows.Forms.ToolStrip
-    Friend WithEvents ToolStripButton2 As System.Windows.Forms.ToolStripButton
-    Friend WithEvents ToolStripButton1 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsbAvaa As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsbTallenna As System.Windows.Forms.ToolStripButton
     Friend WithEvents OpenFileDialog1 As System.Windows.Forms.OpenFileDialog
-    Friend WithEvents ToolStripButton3 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsbSiirto As System.Windows.Forms.ToolStripButton
     Friend WithEvents SerialPort1 As WatchedSerialPort
     Friend WithEvents fpPtlLista As FarPoint.Win.Spread.FpSpread
     Friend WithEvents fpPtlLista_Sheet1 As FarPoint.Win.Spread.SheetView

@@ -69,12 +69,12 @@ Partial Public Class frmMain
                         friend_name = obj("Name").ToString()
                         com_pos = InStr(friend_name, "(COM")
                         If com_pos > 0 Then
-                            Dim tkax As String = Mid(friend_name, com_pos + 4)
+                            Dim portinNumero As String = Mid(friend_name, com_pos + 4)
                             ' "USB Serial Port (COM5)": Mid gives "5)" and removing the last
                             ' character leaves "5" to match rekisteri.
-                            tkax = tkax.Substring(0, Len(tkax) - 1)
+                            portinNumero = portinNumero.Substring(0, Len(portinNumero) - 1)
                             For i = 0 To ports.Count - 1
-                                If tkax = ports(i).rekisteri Then
+                                If portinNumero = ports(i).rekisteri Then
                                     sp = ports(i)
                                     ' com_pos is 1-based, so com_pos - 2 characters end just
                                     ' before " (". The example above gives "USB Serial Port".
@@ -111,7 +111,7 @@ Partial Public Class frmMain
     End Sub
 
     'LUE - avaa excel tiedoston
-    Private Sub ToolStripButton2_Click(sender As Object, e As EventArgs) Handles ToolStripButton2.Click
+    Private Sub tsbAvaa_Click(sender As Object, e As EventArgs) Handles tsbAvaa.Click
         Dim initDir As String = ""
 
         Try
@@ -152,23 +152,22 @@ Partial Public Class frmMain
     End Sub
 
     Private Function haeRunkolaji(str As String) As String
-        Dim strx As String = ""
+        Dim tunnus As String = ""
 
         If str.Contains("(") Then
             ' The string converts to a Char array, so the split is on either parenthesis.
             ' "MÄNTYTUKKI (11)" gives "11". With no "(", the result is empty and the row is
             ' skipped below.
-            strx = str.Split("()".ToCharArray())(1)
+            tunnus = str.Split("()".ToCharArray())(1)
         End If
 
-        haeRunkolaji = strx
+        haeRunkolaji = tunnus
     End Function
 
-    Private Sub ToolStripButton3_Click(sender As Object, e As EventArgs) Handles ToolStripButton3.Click
+    Private Sub tsbSiirto_Click(sender As Object, e As EventArgs) Handles tsbSiirto.Click
         Dim sheet As SheetView
         sheet = fpPtlLista.Sheets(0)
         Dim st As String = ""
-        Dim stlay As String
         Dim ptlrivit As Integer = 0
 
         muodostaSarjaporttiTaulukko(1, True)
@@ -219,31 +218,31 @@ Partial Public Class frmMain
             Next
             st = st & "!"
             'ääkkoset ascii 
-            Dim ee() As Integer = {&HC4, &HD6, &HC5, &HE4, &HF6, &HE5}
-            Dim ee2() As Integer = {&H8E, &H99, &H8F, &H84, &H94, &H86}
-            Dim clcx As Integer = 0
+            Dim aakkosetLatin1() As Integer = {&HC4, &HD6, &HC5, &HE4, &HF6, &HE5}
+            Dim aakkosetCp437() As Integer = {&H8E, &H99, &H8F, &H84, &H94, &H86}
+            Dim tavuja As Integer = 0
             ' UTF-16LE gives two bytes per character, with a zero high byte for characters up to
             ' U+00FF. The loop below drops the zero bytes, so such text becomes one byte per
             ' character; for example "L" (4C 00) becomes 4C.
-            Dim bytearrayx() As Byte = System.Text.Encoding.Unicode.GetBytes(st)
-            Dim outxx(0) As Byte
-            Array.Resize(Of Byte)(outxx, bytearrayx.Count)
-            For bcx = 0 To bytearrayx.Count - 1
-                If bytearrayx(bcx) > 0 Then
+            Dim unicodeTavut() As Byte = System.Text.Encoding.Unicode.GetBytes(st)
+            Dim lahetettavat(0) As Byte
+            Array.Resize(Of Byte)(lahetettavat, unicodeTavut.Count)
+            For ind = 0 To unicodeTavut.Count - 1
+                If unicodeTavut(ind) > 0 Then
                     'MULTIBYTE markki C2/C3
-                    If bytearrayx(bcx) > 195 Then
-                        For n = 0 To ee.Count - 1
-                            If bytearrayx(bcx) = ee(n) Then
-                                outxx(clcx) = ee2(n)
+                    If unicodeTavut(ind) > 195 Then
+                        For n = 0 To aakkosetLatin1.Count - 1
+                            If unicodeTavut(ind) = aakkosetLatin1(n) Then
+                                lahetettavat(tavuja) = aakkosetCp437(n)
                             End If
                         Next
                     Else
-                        outxx(clcx) = bytearrayx(bcx)
+                        lahetettavat(tavuja) = unicodeTavut(ind)
                     End If
-                    clcx += 1
+                    tavuja += 1
                 End If
             Next
-            Array.Resize(Of Byte)(outxx, clcx)
+            Array.Resize(Of Byte)(lahetettavat, tavuja)
 
             AddHandler SerialPort1.DataReceived, AddressOf SerialPort1_DataReceived
 
@@ -285,18 +284,18 @@ Partial Public Class frmMain
                 Try
                     Thread.Sleep(100)
                     Do
-                        Dim chnkx As Integer = 10
+                        Dim pala As Integer = 10
                         ' Sends 10 bytes per write, with a shorter last chunk. 1799 bytes take 180
                         ' writes. DoEvents lets the percentage repaint.
-                        If lncount + chnkx > outxx.Length Then
-                            chnkx = outxx.Length - lncount
+                        If lncount + pala > lahetettavat.Length Then
+                            pala = lahetettavat.Length - lncount
                         End If
-                        SerialPort1.Write(outxx, lncount, chnkx)
-                        lncount = lncount + chnkx
+                        SerialPort1.Write(lahetettavat, lncount, pala)
+                        lncount = lncount + pala
 
-                        ToolStripStatusLabel2.Text = CInt(Math.Round(lncount / outxx.Length * 100, MidpointRounding.AwayFromZero)) & "%"
+                        ToolStripStatusLabel2.Text = CInt(Math.Round(lncount / lahetettavat.Length * 100, MidpointRounding.AwayFromZero)) & "%"
                         Application.DoEvents()
-                    Loop Until lncount >= outxx.Length
+                    Loop Until lncount >= lahetettavat.Length
                 Catch ex As Exception
                     ' The write failed: the reason is shown and no answer is waited for.
                     MsgBox(ex.Message, MsgBoxStyle.Critical, "Siirto")
@@ -469,7 +468,7 @@ Partial Public Class frmMain
         ' ekaKerta True suppresses the missing-file message at startup.
         luePtlLista(moSettings.settings.lastFile, True)
     End Sub
-    Private Sub ToolStripButton1_Click(sender As Object, e As EventArgs) Handles ToolStripButton1.Click
+    Private Sub tsbTallenna_Click(sender As Object, e As EventArgs) Handles tsbTallenna.Click
         Dim sheet As SheetView
         sheet = fpPtlLista.Sheets(0)
 
